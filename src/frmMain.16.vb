@@ -316,7 +316,7 @@ Partial Public Class frmMain
         Dizionari()
         HomePath = Application.StartupPath
         ' Later paths are built by plain concatenation, so the trailing backslash is required.
-        If Right(HomePath, 1) <> "\" Then HomePath &= "\"  ' Paranoia.
+        If Strings.Right(HomePath, 1) <> "\" Then HomePath &= "\"  ' Paranoia.
 
         ' The tables are indexed by whole degrees, 0 to 360 inclusive.
         For i = 0 To 360 : Cos(i) = Math.Cos(i / RadToDeg) : Sin(i) = Math.Sin(i / RadToDeg) : Next i
@@ -325,13 +325,6 @@ Partial Public Class frmMain
         picStones.Image = New Bitmap(287, 287)
         picFoto.Image = picFoto.InitialImage
         chkSGF.Text = WriteTo()
-
-        ' Per-photo arrays hold photos 0 to 999. Stones holds a 19x19 board for each of 1001
-        ' entries.
-        ReDim Partita.Ins(999, R_TerzaSeq4 - 1) : ReDim Partita.NomeFile(999)
-        ReDim Partita.Precedenti(999) : ReDim Partita.Quante(999)
-        ReDim Partita.Stones(18, 18, 1000)
-        ReDim Partita.Vertici(1, 1, 999)
 
         Call EarReddeningMove()
 

@@ -10,8 +10,6 @@ Partial Public Class frmMain
 
     'Dichiarazioni modulo
 
-    Private Const R_TerzaSeq4 As Integer = 2 * 5
-    Private Const R_PassoMossa As Integer = 2 * 6
 
 #Region "File SGF"
 

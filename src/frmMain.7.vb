@@ -21,7 +21,6 @@ Partial Public Class frmMain
 
 #Region "***** Digitalizzatore: Variabili Globali *****"
     ' *************************************************
-    Private Const RadToDeg As Double = 180 / PI
 #End Region
 
 #Region "***** Digitalizzatore: Strato Omografico 2 *****"

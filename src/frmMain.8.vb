@@ -622,7 +622,7 @@ Partial Public Class frmMain
 
         ' DefaultError starts True and turns False at any mismatch, including a header with
         ' another version. When it ends up False, the file is rewritten at the end.
-        If PKini.ReadLine <> "[PhotoKifu v" & Versione & " by Anna Rossi & Paolo Bianchi]" Then DefaultError = False
+        If PKini.ReadLine <> "[PhotoKifu v" & Versione & " by Luca Ferri & Paolo Gatti]" Then DefaultError = False
         ' Lines are read in a fixed order with no key lookup, so a missing or extra line shifts
         ' every value after it.
         Select Case VRead(PKini.ReadLine, "Language=", "EN", DefaultError, Integer.MinValue, Integer.MinValue)
