@@ -40,6 +40,7 @@ Partial Public Class frmMain
             lblStatus.Text = D("Locating goban position.", -1)
             LoadFoto(Files(Numero))
             If Not H2CercaGoban(True) Then InizializzaGoban()
+            InizializzaMiniGoban() : DisegnaMiniGoban(Numero, -1, -1, True)
             Enabler(False, True)
             CalibrazioneManuale(False)
             CalcolaHoshi()

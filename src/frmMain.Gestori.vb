@@ -22,7 +22,6 @@ Partial Public Class frmMain
             DisegnaZoom(P, True, True)
             ' Control points are scaled to image points, as DisegnaZoom does.
             Ricalibra(New Point(CInt(P.X * picFoto.Image.Width / picFoto.Width), CInt(P.Y * picFoto.Image.Height / picFoto.Height)))
-            cmdConferma.BackColor = Color.Yellow
         End If
     End Sub
 
@@ -59,7 +58,6 @@ Partial Public Class frmMain
             ' The magnifier (centred in picStones) shows the image 5 times larger, centred on UltimoZoom.
             Dim P As Point = UltimoZoom + New Size((e.X - picStones.Width \ 2) \ Zoom, (e.Y - picStones.Height \ 2) \ Zoom)
             Ricalibra(P)
-            cmdConferma.BackColor = Color.Yellow
             DisegnaZoom(New PointF(CSng(P.X * picFoto.Width / picFoto.Image.Width), CSng(P.Y * picFoto.Height / picFoto.Image.Height)), True, True)
         End If
     End Sub

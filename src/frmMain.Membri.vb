@@ -56,7 +56,8 @@ Partial Public Class frmMain
     ''' initial image.
     ''' </summary>
     Private Sub EarReddeningMove()
-        ' SGF coordinates (column, row from the top) of the stones on the board.
+        ' SGF coordinates (column, row from the top) of the stones on the board: a sketch of that
+        ' position, not a checked record of the game.
         Const Nere As String = "qddcpqcpeqfqkqnqdjcnqkokqiqgpfmcjdgcfchdlfkelhjjhjmkkkljpjlllm"
         Const Bianche As String = "docqoppddedddfcfqnmqooonpmrkripqmplnjmjokjhnhlggpmmgqfpejfigieiffjfk"
         NxN = 19 : NN1 = 18

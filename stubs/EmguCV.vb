@@ -278,6 +278,19 @@ Namespace Emgu.CV
             Next
         End Sub
 
+        ''' <summary>The ROI as doubles, row by row, channels together.</summary>
+        Friend Function Piatto(r As Rectangle) As Double()
+            Dim v(r.Width * r.Height * NCh - 1) As Double, k As Integer = 0
+            For y As Integer = r.Top To r.Bottom - 1
+                For x As Integer = r.Left To r.Right - 1
+                    For ch As Integer = 0 To NCh - 1
+                        v(k) = G(y, x, ch) : k += 1
+                    Next
+                Next
+            Next
+            Return v
+        End Function
+
         Default Public ReadOnly Property Item(row As Integer, col As Integer) As TColor
             Get
                 Dim c As New TColor
@@ -608,26 +621,35 @@ Namespace Emgu.CV
         Public Function MatchTemplate(template As Image(Of TColor, TDepth), method As TemplateMatchingType) As Image(Of Gray, Single)
             Dim r As Rectangle = ROI, t As Rectangle = template.ROI
             Dim W As Integer = Math.Max(1, r.Width - t.Width + 1), H As Integer = Math.Max(1, r.Height - t.Height + 1)
+            Dim tw As Integer = Math.Min(t.Width, r.Width), th As Integer = Math.Min(t.Height, r.Height)
+            Dim Ri() As Double = Piatto(r), Te() As Double = template.Piatto(t)
             Dim img As New Image(Of Gray, Single)(W, H), ST As Double = 0
-            For j As Integer = 0 To t.Height - 1
-                For i As Integer = 0 To t.Width - 1
+            For j As Integer = 0 To th - 1
+                For k As Integer = j * t.Width * NCh To (j * t.Width + tw) * NCh - 1
+                    ST += Te(k) * Te(k)
+                Next
+            Next
+            ' Sums of squares over the windows, by a summed-area table.
+            Dim Q(r.Height, r.Width) As Double
+            For y As Integer = 0 To r.Height - 1
+                For x As Integer = 0 To r.Width - 1
+                    Dim q0 As Double = 0
                     For ch As Integer = 0 To NCh - 1
-                        ST += template.G(t.Y + j, t.X + i, ch) ^ 2
+                        q0 += Ri((y * r.Width + x) * NCh + ch) ^ 2
                     Next
+                    Q(y + 1, x + 1) = q0 + Q(y, x + 1) + Q(y + 1, x) - Q(y, x)
                 Next
             Next
             For y As Integer = 0 To H - 1
                 For x As Integer = 0 To W - 1
-                    Dim SI As Double = 0, SD As Double = 0
-                    For j As Integer = 0 To Math.Min(t.Height, r.Height) - 1
-                        For i As Integer = 0 To Math.Min(t.Width, r.Width) - 1
-                            For ch As Integer = 0 To NCh - 1
-                                Dim v As Double = G(r.Y + y + j, r.X + x + i, ch)
-                                SI += v * v : SD += (v - template.G(t.Y + j, t.X + i, ch)) ^ 2
-                            Next
+                    Dim SI As Double = Q(y + th, x + tw) - Q(y, x + tw) - Q(y + th, x) + Q(y, x), SIT As Double = 0
+                    For j As Integer = 0 To th - 1
+                        Dim a As Integer = ((y + j) * r.Width + x) * NCh, b As Integer = j * t.Width * NCh
+                        For k As Integer = 0 To tw * NCh - 1
+                            SIT += Ri(a + k) * Te(b + k)
                         Next
                     Next
-                    Dim Den As Double = Math.Sqrt(SI * ST)
+                    Dim Den As Double = Math.Sqrt(SI * ST), SD As Double = Math.Max(0, SI - 2 * SIT + ST)
                     img.Data(y, x, 0) = CSng(If(Den = 0 OrElse SD / Den >= 1, 1, SD / Den))
                 Next
             Next
@@ -748,15 +770,26 @@ Namespace Emgu.CV
                 Next
             End If
             Dim W As Integer = src.Width, H As Integer = src.Height, NCh As Integer = src.NCh
-            Dim T(H - 1, W - 1, NCh - 1) As Double
+            Dim Sorg() As Double = src.Piatto(New Drawing.Rectangle(0, 0, W, H)), T(Sorg.Length - 1) As Double
+            Dim Ix(W - 1, n - 1) As Integer, Iy(H - 1, n - 1) As Integer
+            For x As Integer = 0 To W - 1
+                For i As Integer = 0 To n - 1
+                    Ix(x, i) = Rifletti(x + i - n \ 2, W)
+                Next
+            Next
+            For y As Integer = 0 To H - 1
+                For i As Integer = 0 To n - 1
+                    Iy(y, i) = Rifletti(y + i - n \ 2, H)
+                Next
+            Next
             For y As Integer = 0 To H - 1
                 For x As Integer = 0 To W - 1
                     For ch As Integer = 0 To NCh - 1
                         Dim v As Double = 0
                         For i As Integer = 0 To n - 1
-                            v += k(i) * src.G(y, Rifletti(x + i - n \ 2, W), ch)
+                            v += k(i) * Sorg((y * W + Ix(x, i)) * NCh + ch)
                         Next
-                        T(y, x, ch) = v
+                        T((y * W + x) * NCh + ch) = v
                     Next
                 Next
             Next
@@ -766,7 +799,7 @@ Namespace Emgu.CV
                     For ch As Integer = 0 To NCh - 1
                         Dim v As Double = 0
                         For i As Integer = 0 To n - 1
-                            v += k(i) * T(Rifletti(y + i - n \ 2, H), x, ch)
+                            v += k(i) * T((Iy(y, i) * W + x) * NCh + ch)
                         Next
                         dst.S(y, x, ch, v)
                     Next

@@ -1,0 +1,73 @@
+Imports System.Reflection
+Imports System.Threading
+
+''' <summary>
+''' The main window as the program opens it: frmMain shown on a thread of its own with a message
+''' loop. Tests act on it through Esegui (on that thread) and reach private members by reflection.
+''' </summary>
+Public Class Finestra
+    Implements IDisposable
+
+    Public Form As frmMain
+    Private ReadOnly Filo As Thread
+
+    Public Sub New()
+        Dim Pronta As New ManualResetEvent(False)
+        Filo = New Thread(Sub()
+                              Form = New frmMain()
+                              Form.Show()
+                              Pronta.Set()
+                              Application.Run()
+                          End Sub)
+        Filo.SetApartmentState(ApartmentState.STA)
+        Filo.IsBackground = True
+        Filo.Start()
+        Pronta.WaitOne()
+    End Sub
+
+    Public Function Esegui(Of T)(f As Func(Of T)) As T
+        Return CType(Form.Invoke(f), T)
+    End Function
+    Public Sub Esegui(a As Action)
+        Form.Invoke(a)
+    End Sub
+    ''' <summary>Starts a in the window's thread without waiting for it (a click that runs a loop).</summary>
+    Public Sub Avvia(a As Action)
+        Form.BeginInvoke(a)
+    End Sub
+    ''' <summary>Waits until the condition, read on the window's thread, holds.</summary>
+    Public Sub Attendi(c As Func(Of Boolean), Optional secondi As Integer = 240)
+        Dim Fine As DateTime = Now.AddSeconds(secondi)
+        Do Until Esegui(c)
+            If Now > Fine Then Throw New TimeoutException()
+            Thread.Sleep(50)
+        Loop
+    End Sub
+
+    Private Shared Function Membro(nome As String) As MemberInfo
+        Return GetType(frmMain).GetMember(nome, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance Or BindingFlags.Static)(0)
+    End Function
+    ''' <summary>A private field of frmMain.</summary>
+    Public Property Campo(nome As String) As Object
+        Get
+            Return Esegui(Function() CType(Membro(nome), FieldInfo).GetValue(Form))
+        End Get
+        Set(value As Object)
+            Esegui(Sub() CType(Membro(nome), FieldInfo).SetValue(Form, value))
+        End Set
+    End Property
+    ''' <summary>Calls a private method of frmMain on the window's thread.</summary>
+    Public Function Chiama(nome As String, ParamArray argomenti() As Object) As Object
+        Return Esegui(Function() CType(Membro(nome), MethodInfo).Invoke(Form, argomenti))
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Esegui(Sub() Application.ExitThread())
+    End Sub
+End Class
+
+''' <summary>One window for every test of the collection, as one program instance.</summary>
+<CollectionDefinition("Finestra")>
+Public Class CollezioneFinestra
+    Implements ICollectionFixture(Of Finestra)
+End Class
