@@ -341,8 +341,9 @@ Partial Public Class frmMain
         cmdPasso.Text = If(ColoreMossa(Mosse) = D("W", -1), D("White", -1), D("Black", -1)) & D(" passed", -1)
 
         If chkMassimizza.Checked Then MassimizzaForm()
-        cmdElabora.Enabled = True : cmdElabora.ImageKey = "cmdPlay.png"
-        Enabler(True, False)
+        cmdElabora.ImageKey = "cmdPlay.png"
+        ' The answers, disabled since the calibration, are enabled with the editing.
+        Enabler(True, True)
         BottoniErrore(N = 0, N = 2 Or N = 6, N = 2 Or N = 6, N = 3, N = 4, N = 5, N = 6, True)
 
         Risposta = R_Nessuna

@@ -36,10 +36,10 @@ Public Class Finestra
         Form.BeginInvoke(a)
     End Sub
     ''' <summary>Waits until the condition, read on the window's thread, holds.</summary>
-    Public Sub Attendi(c As Func(Of Boolean), Optional secondi As Integer = 240)
+    Public Sub Attendi(c As Func(Of Boolean), Optional secondi As Integer = 120)
         Dim Fine As DateTime = Now.AddSeconds(secondi)
         Do Until Esegui(c)
-            If Now > Fine Then Throw New TimeoutException()
+            If Now > Fine Then Throw New TimeoutException(Esegui(Function() CStr(Campo("Status")) & ": " & Form.lblStatus.Text & " / " & Form.Text))
             Thread.Sleep(50)
         Loop
     End Sub

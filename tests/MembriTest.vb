@@ -64,9 +64,10 @@ Public Class MembriTest
         ' With analyses of the same photo in the folder, SavePK sorts them and saves the next one.
         Dim Titolo As String = "N" & Now.Ticks, Nomi As New List(Of String)
         For i As Integer = 1 To 3
+            Dim n As Integer = i
             W.Esegui(Sub()
                          W.Form.txtTitolo.Text = Titolo
-                         W.Form.txtBianco.Text = "Bianco " & i
+                         W.Form.txtBianco.Text = "Bianco " & n
                      End Sub)
             Dim Esiste As Boolean = False
             Nomi.Add(CStr(W.Esegui(Function() W.Chiama("SavePK", False, Esiste))))

@@ -1,0 +1,82 @@
+''' <summary>The processing loop, from cmdElabora with the grid confirmed, as the user runs it.</summary>
+<Collection("Finestra")>
+Public Class ElaborazioneTest
+    Private ReadOnly W As Finestra
+    Public Sub New(w As Finestra)
+        Me.W = w
+    End Sub
+
+    ''' <summary>A run from the Start state: the grid is confirmed as it is found.</summary>
+    Public Shared Sub Avvia(W As Finestra, Primo As String, Ultimo As String, Titolo As String)
+        W.Chiama("ResetGlobale")
+        W.Esegui(Sub()
+                     W.Form.optEN.Checked = True
+                     W.Form.trbPausa.Value = 0
+                     W.Form.chkPK.Checked = True : W.Form.chkSGF.Checked = True : W.Form.chkKifu.Checked = True
+                     W.Form.cboRegole.Text = D("Japanese") : W.Form.cboHandicap.SelectedIndex = -1
+                     W.Form.txtTitolo.Text = Titolo
+                     W.Form.txtPrimoFile.Text = Primo
+                     W.Form.txtUltimoFile.Text = Ultimo
+                 End Sub)
+        W.Avvia(Sub() W.Form.cmdElabora.PerformClick())
+        W.Attendi(Function() W.Form.cmdConferma.Visible)
+        W.Esegui(Sub() W.Form.cmdConferma.PerformClick())
+    End Sub
+    ''' <summary>Waits for the next anomaly and returns its message.</summary>
+    Public Shared Function Anomalia(W As Finestra) As String
+        W.Attendi(Function() CStr(W.Campo("Status")) = "Error" And W.Form.tabContenitore.SelectedTab Is W.Form.tabErrori)
+        Return W.Esegui(Function() W.Form.lblSituazione.Text)
+    End Function
+    ''' <summary>The end: Black's side confirmed, the results read and closed.</summary>
+    Public Shared Function Fine(W As Finestra) As String
+        W.Attendi(Function() W.Form.cmdPosizioneNero.Visible)
+        W.Esegui(Sub() W.Form.cmdPosizioneNero.PerformClick())
+        W.Attendi(Function() W.Form.cmdOK.Visible And W.Form.cmdOK.Enabled)
+        Dim Risultati As String = W.Esegui(Function() W.Form.cmdOK.Text)
+        W.Esegui(Sub() W.Form.cmdOK.PerformClick())
+        Assert.Equal("End", CStr(W.Campo("Status")))
+        Return Risultati
+    End Function
+    Public Shared Function Mosse(W As Finestra) As String()
+        Return W.Esegui(Function()
+                            Dim l As New List(Of String)
+                            For i As Integer = 0 To W.Form.lstMosse.Rows.Count - 2
+                                l.Add(Trim(CStr(W.Form.lstMosse(0, i).Value) & CStr(W.Form.lstMosse(1, i).Value)))
+                            Next
+                            Return l.ToArray()
+                        End Function)
+    End Function
+
+    ''' <summary>The photos of the game of the first run: one stone more a photo, two in the fifth.</summary>
+    Public Shared Function Sequenza(c As String) As String()
+        Return {Salva(c, "IMG1.jpg"),
+            Salva(c, "IMG2.jpg", {2, 2, 1}),
+            Salva(c, "IMG3.jpg", {2, 2, 1}, {6, 6, -1}),
+            Salva(c, "IMG4.jpg", {2, 2, 1}, {6, 6, -1}, {6, 2, 1}),
+            Salva(c, "IMG5.jpg", {2, 2, 1}, {6, 6, -1}, {6, 2, 1}, {2, 6, -1}, {4, 4, 1}),
+            Salva(c, "IMG10.jpg", {2, 2, 1}, {6, 6, -1}, {6, 2, 1}, {2, 6, -1}, {4, 4, 1}, {4, 6, -1})}
+    End Function
+
+    <Fact>
+    Public Sub DalleFotoAllaListaDelleMosse()
+        Dim c As String = Path.Combine(Path.GetTempPath(), "pka" & Now.Ticks), Titolo As String = "A" & Now.Ticks
+        Dim f() As String = Sequenza(c)
+        Avvia(W, f(0), f(5), Titolo)
+        Assert.Equal("Two moves found: C3 and E5", Anomalia(W))
+        Assert.Equal({"001. B: C7", "002. W: G3", "003. B: G7"}, Mosse(W))
+        Assert.True(W.Esegui(Function() W.Form.cmdDueMosse.Visible And W.Form.cmdPrimaMossa.Visible And W.Form.cmdScarta.Visible))
+        Assert.False(W.Esegui(Function() W.Form.cmdMossa1PassoMossa2.Visible Or W.Form.cmdPrimaSequenza.Visible Or W.Form.cmdPasso.Visible))
+        Assert.Equal("Abnormal situation. Analysis up to this position saved.", W.Esegui(Function() W.Form.lblStatus.Text))
+        W.Esegui(Sub() W.Form.cmdDueMosse.PerformClick())
+        Dim Risultati As String = Fine(W)
+        Assert.Equal({"001. B: C7", "002. W: G3", "003. B: G7", "004. W: C3", "005. B: E5", "006. W: E3"}, Mosse(W))
+        Dim Cartella As String = CStr(W.Esegui(Function() HomePath)).TrimEnd("\"c)
+        Dim Scritti() As String = Directory.GetFiles(Cartella, Titolo & "*")
+        Assert.Contains(Scritti, Function(n) n.EndsWith(".sgf"))
+        Assert.Contains(Scritti, Function(n) n.EndsWith(".png"))
+        Assert.Equal(2, Scritti.Count(Function(n) n.EndsWith(".pk")))
+        Dim Sgf As String = File.ReadAllText(Scritti.First(Function(n) n.EndsWith(".sgf")))
+        Assert.Contains(";B[cc];W[gg];B[gc];W[cg];B[ee];W[eg]", Sgf)
+        Assert.Contains("5 pictures has been examined making a total of 6 moves.", Risultati)
+    End Sub
+End Class
