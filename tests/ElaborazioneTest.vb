@@ -27,6 +27,11 @@ Public Class ElaborazioneTest
         W.Attendi(Function() CStr(W.Campo("Status")) = "Error" And W.Form.tabContenitore.SelectedTab Is W.Form.tabErrori)
         Return W.Esegui(Function() W.Form.lblSituazione.Text)
     End Function
+    ''' <summary>Answers the anomaly with a button of tabErrori and waits until the run takes it.</summary>
+    Public Shared Sub Rispondi(W As Finestra, Bottone As Func(Of Button))
+        W.Esegui(Sub() Bottone().PerformClick())
+        W.Attendi(Function() CStr(W.Campo("Status")) <> "Error")
+    End Sub
     ''' <summary>The end: Black's side confirmed, the results read and closed.</summary>
     Public Shared Function Fine(W As Finestra) As String
         W.Attendi(Function() W.Form.cmdPosizioneNero.Visible)
@@ -67,7 +72,7 @@ Public Class ElaborazioneTest
         Assert.True(W.Esegui(Function() W.Form.cmdDueMosse.Visible And W.Form.cmdPrimaMossa.Visible And W.Form.cmdScarta.Visible))
         Assert.False(W.Esegui(Function() W.Form.cmdMossa1PassoMossa2.Visible Or W.Form.cmdPrimaSequenza.Visible Or W.Form.cmdPasso.Visible))
         Assert.Equal("Abnormal situation. Analysis up to this position saved.", W.Esegui(Function() W.Form.lblStatus.Text))
-        W.Esegui(Sub() W.Form.cmdDueMosse.PerformClick())
+        Rispondi(W, Function() W.Form.cmdDueMosse)
         Dim Risultati As String = Fine(W)
         Assert.Equal({"001. B: C7", "002. W: G3", "003. B: G7", "004. W: C3", "005. B: E5", "006. W: E3"}, Mosse(W))
         Dim Cartella As String = CStr(W.Esegui(Function() HomePath)).TrimEnd("\"c)
