@@ -271,7 +271,7 @@ Partial Public Class frmMain
             If NMosse = 5 Then Mossa(0) = O(0)
         ElseIf C.Count = 2 And O.Count = 0 Or O.Count = 2 And C.Count = 0 Then
             NMosse = 6
-            If C.Count = 0 Then Mossa(0) = O(0) : Mossa(1) = O(1)
+            If C.Count = 2 Then Mossa(0) = C(0) : Mossa(1) = C(1) Else Mossa(0) = O(0) : Mossa(1) = O(1)
         ElseIf C.Count > 2 Or O.Count > 2 Then
             NMosse = 0
         Else

@@ -20,8 +20,7 @@ Public Class CaricaPKTest
         ElaborazioneTest.Rispondi(W, Function() W.Form.cmdDueMosse)
         ElaborazioneTest.Fine(W)
 
-        W.Chiama("ResetGlobale")
-        W.Esegui(Sub() W.Form.txtTitolo.Text = "")
+        W.Azzera()
         Dim Analisi As String = Path.Combine(c, Titolo & " [Photo 004].pk")
         Assert.True(File.Exists(Analisi))
         W.Esegui(Sub() W.Form.txtPrimoFile.Text = Analisi)

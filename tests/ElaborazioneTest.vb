@@ -7,11 +7,10 @@ Public Class ElaborazioneTest
     End Sub
 
     ''' <summary>A run from the Start state: the grid is confirmed as it is found.</summary>
-    Public Shared Sub Avvia(W As Finestra, Primo As String, Ultimo As String, Titolo As String)
-        W.Chiama("ResetGlobale")
+    Public Shared Sub Avvia(W As Finestra, Primo As String, Ultimo As String, Titolo As String, Optional Pausa As Integer = 0)
+        W.Azzera()
         W.Esegui(Sub()
-                     W.Form.optEN.Checked = True
-                     W.Form.trbPausa.Value = 0
+                     W.Form.trbPausa.Value = Pausa
                      W.Form.chkPK.Checked = True : W.Form.chkSGF.Checked = True : W.Form.chkKifu.Checked = True
                      W.Form.cboRegole.Text = D("Japanese") : W.Form.cboHandicap.SelectedIndex = -1
                      W.Form.txtTitolo.Text = Titolo
@@ -83,5 +82,51 @@ Public Class ElaborazioneTest
         Dim Sgf As String = File.ReadAllText(Scritti.First(Function(n) n.EndsWith(".sgf")))
         Assert.Contains(";B[cc];W[gg];B[gc];W[cg];B[ee];W[eg]", Sgf)
         Assert.Contains("5 pictures has been examined making a total of 6 moves.", Risultati)
+    End Sub
+
+    <Fact>
+    Public Sub RisposteAnomaliePausaEArresto()
+        Dim c As String = Path.Combine(Path.GetTempPath(), "pkr" & Now.Ticks), Titolo As String = "R" & Now.Ticks
+        Dim f() As String = {Salva(c, "IMG1.jpg"),
+            Salva(c, "IMG2.jpg", {2, 2, 1}),
+            Salva(c, "IMG3.jpg", {2, 2, 1}),
+            Salva(c, "IMG4.jpg", {2, 2, 1}, {6, 2, 1}, {2, 6, 1}),
+            Salva(c, "IMG5.jpg", {2, 2, 1}, {6, 2, 1}, {2, 6, 1}, {4, 4, 1}),
+            Salva(c, "IMG6.jpg", {2, 2, 1}, {6, 2, 1}, {2, 6, 1}, {4, 4, 1}, {6, 6, -1}),
+            Salva(c, "IMG7.jpg", {2, 2, 1}, {6, 2, 1}, {2, 6, 1}, {4, 4, 1}, {6, 6, -1}, {4, 6, 1}),
+            Salva(c, "IMG8.jpg", {2, 2, 1}, {6, 2, 1}, {2, 6, 1}, {4, 4, 1}, {6, 6, -1}, {4, 6, 1}, {4, 2, -1})}
+        ' With a pause between the photos, the window answers the clicks at once.
+        Avvia(W, f(0), f(7), Titolo, 1)
+        ' The same photo again: White passed.
+        Assert.Equal("No moves found.", Anomalia(W))
+        Assert.Equal("White passed", W.Esegui(Function() W.Form.cmdPasso.Text))
+        Rispondi(W, Function() W.Form.cmdPasso)
+        ' Two black stones: move, White's pass, move.
+        Assert.Equal("Two moves found, both of Black: C3 and G7", Anomalia(W))
+        Rispondi(W, Function() W.Form.cmdMossa1PassoMossa2)
+        ' A black stone while White is to move: White passed first.
+        Assert.Equal("Black move found (E5), but it is White's turn", Anomalia(W))
+        Rispondi(W, Function() W.Form.cmdPassoMossa)
+        Assert.Equal({"001. B: C7", "002. W: Pass", "003. B: C3", "004. W: Pass", "005. B: G7", "006. W: Pass", "007. B: E5"}, Mosse(W))
+
+        ' Pause: the run waits with Play enabled, then goes on.
+        W.Esegui(Sub() W.Form.cmdElabora.PerformClick())
+        W.Attendi(Function() CStr(W.Campo("Status")) = "Pause")
+        Dim Raggiunta As Integer = CInt(W.Campo("NumeroAttuale"))
+        Threading.Thread.Sleep(1000)
+        Assert.Equal(Raggiunta, CInt(W.Campo("NumeroAttuale")))
+        Assert.True(W.Esegui(Function() W.Form.cmdElabora.Enabled))
+        W.Esegui(Sub() W.Form.cmdElabora.PerformClick())
+        W.Attendi(Function() CInt(W.Campo("NumeroAttuale")) > Raggiunta)
+
+        ' Holding cmdArresta (here during a second pause) stops the run at the photo reached.
+        W.Esegui(Sub() W.Form.cmdElabora.PerformClick())
+        W.Attendi(Function() CStr(W.Campo("Status")) = "Pause")
+        W.Esegui(Sub() W.Chiama("cmdArresta_MouseDown", W.Form.cmdArresta, New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0)))
+        Fine(W)
+        Dim Fermata As Integer = CInt(W.Campo("NumeroAttuale"))
+        Assert.True(Fermata < 7)
+        Assert.Equal(Fermata, W.Esegui(Function() W.Form.trbMosse.Maximum))
+        Assert.Equal(7 + Fermata - 4, Mosse(W).Length)
     End Sub
 End Class

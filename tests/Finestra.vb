@@ -61,6 +61,15 @@ Public Class Finestra
         Return Esegui(Function() CType(Membro(nome), MethodInfo).Invoke(Form, argomenti))
     End Function
 
+    ''' <summary>Back to the start of a session, in English, with no game details.</summary>
+    Public Sub Azzera()
+        Chiama("ResetGlobale")
+        Esegui(Sub()
+                   Form.optEN.Checked = True
+                   Form.txtTitolo.Text = ""
+               End Sub)
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         Esegui(Sub() Application.ExitThread())
     End Sub

@@ -14,6 +14,7 @@ Public Class GestoriTest
 
     <Fact>
     Public Sub FileDigitatiOTrascinatiAbilitanoPlay()
+        W.Azzera()
         Dim c As String = Path.Combine(Path.GetTempPath(), "pkf" & Now.Ticks)
         Dim p1 As String = Salva(c, "A1.jpg"), p2 As String = Salva(c, "A2.jpg")
         W.Esegui(Sub()
@@ -36,6 +37,7 @@ Public Class GestoriTest
 
     <Fact>
     Public Sub DettagliDellaPartita()
+        W.Azzera()
         ' The details that name the files drop the characters a file name can't hold.
         W.Esegui(Sub()
                      W.Form.txtBianco.Text = "Ann/a:" : W.Form.txtNero.Text = "Bob"
@@ -93,7 +95,7 @@ Public Class GestoriTest
 
     <Fact>
     Public Sub CursoriESchede()
-        W.Esegui(Sub() W.Form.optEN.Checked = True)
+        W.Azzera()
         W.Esegui(Sub() W.Form.trbPausa.Value = 3)
         Assert.Equal("Pause between pictures: 2 seconds.", W.Esegui(Function() W.Form.lblPausa.Text))
         W.Esegui(Sub() W.Form.trbPausa.Value = 2)

@@ -41,7 +41,9 @@ Public Module Goban
         Directory.CreateDirectory(Cartella)
         Dim f As String = Path.Combine(Cartella, Nome)
         Using b As Bitmap = Foto(Pietre)
-            b.Save(f, Imaging.ImageFormat.Jpeg)
+            Dim Qualita As New Imaging.EncoderParameters(1)
+            Qualita.Param(0) = New Imaging.EncoderParameter(Imaging.Encoder.Quality, 95L)
+            b.Save(f, Array.Find(Imaging.ImageCodecInfo.GetImageEncoders(), Function(e) e.FormatID = Imaging.ImageFormat.Jpeg.Guid), Qualita)
         End Using
         Return f
     End Function

@@ -62,6 +62,7 @@ Public Class MembriTest
         Assert.Equal({"img1.jpg", "IMG2.jpg", "IMG10.jpg"}, Array.ConvertAll(l, Function(f) Path.GetFileName(f)))
 
         ' With analyses of the same photo in the folder, SavePK sorts them and saves the next one.
+        W.Azzera()
         Dim Titolo As String = "N" & Now.Ticks, Nomi As New List(Of String)
         For i As Integer = 1 To 3
             Dim n As Integer = i
