@@ -39,13 +39,19 @@ Partial Public Class frmMain
     Private Sub DrawFlattedGroupBox(ByVal g As Graphics, ByVal box As GroupBox, ByVal c As Color, ByVal width As Integer)
         Dim Testo As Size = TextRenderer.MeasureText(box.Text, box.Font)
         Dim Alto As Integer = Testo.Height \ 2
-        g.Clear(box.BackColor)
+        ' The etched frame is painted over with the background, then the flat one is drawn.
+        Using b As New Pen(box.BackColor, 3)
+            g.DrawRectangle(b, 0, Alto - 1, box.Width - 1, box.Height - Alto)
+        End Using
         Using p As New Pen(c, width)
             g.DrawLine(p, 0, Alto, 6, Alto)
             g.DrawLine(p, If(box.Text = "", 6, 8 + Testo.Width), Alto, box.Width - 1, Alto)
             g.DrawLine(p, box.Width - 1, Alto, box.Width - 1, box.Height - 1)
             g.DrawLine(p, box.Width - 1, box.Height - 1, 0, box.Height - 1)
             g.DrawLine(p, 0, box.Height - 1, 0, Alto)
+        End Using
+        Using b As New SolidBrush(box.BackColor)
+            g.FillRectangle(b, 6, 0, Testo.Width + 2, Testo.Height)
         End Using
         TextRenderer.DrawText(g, box.Text, box.Font, New Point(7, 0), If(box.Enabled, box.ForeColor, SystemColors.GrayText))
     End Sub

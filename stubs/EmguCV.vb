@@ -414,16 +414,17 @@ Namespace Emgu.CV
             Return img
         End Function
 
-        ''' <summary>A new 24-bit copy of the ROI.</summary>
+        ''' <summary>A new opaque 32-bit copy of the ROI (Mono's libgdiplus does not paint 24-bit bitmaps on screen).</summary>
         Public Function ToBitmap() As Bitmap
-            Dim r As Rectangle = ROI, bmp As New Bitmap(r.Width, r.Height, PixelFormat.Format24bppRgb)
-            Dim bd As BitmapData = bmp.LockBits(New Rectangle(0, 0, r.Width, r.Height), ImageLockMode.WriteOnly, PixelFormat.Format24bppRgb)
+            Dim r As Rectangle = ROI, bmp As New Bitmap(r.Width, r.Height, PixelFormat.Format32bppArgb)
+            Dim bd As BitmapData = bmp.LockBits(New Rectangle(0, 0, r.Width, r.Height), ImageLockMode.WriteOnly, PixelFormat.Format32bppArgb)
             Dim riga(bd.Stride - 1) As Byte
             For y As Integer = 0 To r.Height - 1
                 For x As Integer = 0 To r.Width - 1
                     For ch As Integer = 0 To 2
-                        riga(3 * x + ch) = Satura(G(y + r.Y, x + r.X, Math.Min(ch, NCh - 1)))
+                        riga(4 * x + ch) = Satura(G(y + r.Y, x + r.X, Math.Min(ch, NCh - 1)))
                     Next
+                    riga(4 * x + 3) = 255
                 Next
                 Runtime.InteropServices.Marshal.Copy(riga, 0, bd.Scan0 + y * bd.Stride, bd.Stride)
             Next
