@@ -377,7 +377,7 @@ Partial Public Class frmMain
 
     Private Sub cmdMiniGoban_Click(sender As Object, e As EventArgs) Handles cmd0.Click, cmdSX.Click, cmdDX.Click
         Dim X As Integer, Y As Integer
-        Select Case CType(sender, Button).Name
+        Select Case CType(sender, Control).Name
             Case "cmdSX"
                 ' Going back shows the move after the last move of earlier photos, or the current
                 ' move on the current photo.

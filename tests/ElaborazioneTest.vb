@@ -71,6 +71,13 @@ Public Class ElaborazioneTest
         Assert.True(W.Esegui(Function() W.Form.cmdDueMosse.Visible And W.Form.cmdPrimaMossa.Visible And W.Form.cmdScarta.Visible))
         Assert.False(W.Esegui(Function() W.Form.cmdMossa1PassoMossa2.Visible Or W.Form.cmdPrimaSequenza.Visible Or W.Form.cmdPasso.Visible))
         Assert.Equal("Abnormal situation. Analysis up to this position saved.", W.Esegui(Function() W.Form.lblStatus.Text))
+        ' Resting the pointer on C7 shows its tooltip (tmrHover follows the pointer).
+        Dim Immagine As Size = W.Esegui(Function() W.Form.picFoto.Image.Size), Box As Size = W.Esegui(Function() W.Form.picFoto.Size)
+        Dim Punto As New Point((Margine + 2 * Passo) * Box.Width \ Immagine.Width, (Margine - 30 + 2 * Passo) * Box.Height \ Immagine.Height)
+        W.Esegui(Sub() Cursor.Position = W.Form.picFoto.PointToScreen(Punto))
+        W.Attendi(Function() W.Form.lblToolTip.Visible, 10)
+        Assert.Equal("C7" & vbCrLf & "move 001.", W.Esegui(Function() W.Form.lblToolTip.Text))
+        W.Esegui(Sub() Cursor.Position = New Point(0, 0))
         Rispondi(W, Function() W.Form.cmdDueMosse)
         Dim Risultati As String = Fine(W)
         Assert.Equal({"001. B: C7", "002. W: G3", "003. B: G7", "004. W: C3", "005. B: E5", "006. W: E3"}, Mosse(W))
@@ -82,6 +89,13 @@ Public Class ElaborazioneTest
         Dim Sgf As String = File.ReadAllText(Scritti.First(Function(n) n.EndsWith(".sgf")))
         Assert.Contains(";B[cc];W[gg];B[gc];W[cg];B[ee];W[eg]", Sgf)
         Assert.Contains("5 pictures has been examined making a total of 6 moves.", Risultati)
+        ' The photo slider goes to a photo with its position.
+        W.Esegui(Sub()
+                     W.Form.trbMosse.Value = 2
+                     W.Chiama("trbMosse_Scroll", W.Form.trbMosse, EventArgs.Empty)
+                 End Sub)
+        Assert.EndsWith("IMG3.jpg - PhotoKifu by Sample Author & Other Author", W.Esegui(Function() W.Form.Text))
+        Assert.Equal(2, CInt(W.Esegui(Function() W.Form.picStones.Tag)))
     End Sub
 
     <Fact>
