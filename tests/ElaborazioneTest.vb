@@ -79,6 +79,12 @@ Public Class ElaborazioneTest
         Assert.Equal("C7" & vbCrLf & "move 001.", W.Esegui(Function() W.Form.lblToolTip.Text))
         W.Esegui(Sub() Cursor.Position = New Point(0, 0))
         Rispondi(W, Function() W.Form.cmdDueMosse)
+        ' Black's side chosen with the mouse: the side of the board under the pointer.
+        W.Attendi(Function() W.Form.cmdPosizioneNero.Visible)
+        For Each Verso In {(New Point(W.Esegui(Function() W.Form.picFoto.Width) - 5, Punto.Y), "E"), (New Point(Punto.X + 20, W.Esegui(Function() W.Form.picFoto.Height) - 5), "S")}
+            W.Chiama("picFoto_MouseDown", W.Form.picFoto, New MouseEventArgs(MouseButtons.Left, 1, Verso.Item1.X, Verso.Item1.Y, 0))
+            Assert.Equal(Verso.Item2, CStr(W.Campo("PosN")))
+        Next
         Dim Risultati As String = Fine(W)
         Assert.Equal({"001. B: C7", "002. W: G3", "003. B: G7", "004. W: C3", "005. B: E5", "006. W: E3"}, Mosse(W))
         Dim Cartella As String = CStr(W.Esegui(Function() HomePath)).TrimEnd("\"c)
