@@ -86,16 +86,10 @@ Partial Public Class frmMain
             Suicidio = Passo
             If N = 1 Then
                 MossaOK(Mossa(0))
-                If Partita.Stones(Mossa(0).X, Mossa(0).Y, Numero) = 0 Then Suicidio = Mossa(0)
+                If Mossa(0).X >= 0 AndAlso Partita.Stones(Mossa(0).X, Mossa(0).Y, Numero) = 0 Then Suicidio = Mossa(0)
             End If
-            If N <> 1 Or Suicidio <> Passo Then
-                Select Case GestioneAnomalia(N, Mossa, Suicidio)
-                    Case R_Rianalizza
-                        Continue Do
-                    Case R_Elabora
-                        ' Play after the list was edited: the run goes on with the next photo.
-                End Select
-            End If
+            ' After the answer the run goes on with the next photo, or analyses this one again.
+            If (N <> 1 Or Suicidio <> Passo) AndAlso GestioneAnomalia(N, Mossa, Suicidio) = R_Rianalizza Then Continue Do
 
             ' f. Redraw and wait.
             MossaAttuale = Mosse
