@@ -110,17 +110,23 @@ Public Class ElaborazioneTest
         Dim f() As String = {Salva(c, "IMG1.jpg"),
             Salva(c, "IMG2.jpg", {2, 2, 1}),
             Salva(c, "IMG3.jpg", {2, 2, 1}),
+            Nascosto(c, "IMG3a.jpg"),
             Salva(c, "IMG4.jpg", {2, 2, 1}, {6, 2, 1}, {2, 6, 1}),
             Salva(c, "IMG5.jpg", {2, 2, 1}, {6, 2, 1}, {2, 6, 1}, {4, 4, 1}),
             Salva(c, "IMG6.jpg", {2, 2, 1}, {6, 2, 1}, {2, 6, 1}, {4, 4, 1}, {6, 6, -1}),
             Salva(c, "IMG7.jpg", {2, 2, 1}, {6, 2, 1}, {2, 6, 1}, {4, 4, 1}, {6, 6, -1}, {4, 6, 1}),
             Salva(c, "IMG8.jpg", {2, 2, 1}, {6, 2, 1}, {2, 6, 1}, {4, 4, 1}, {6, 6, -1}, {4, 6, 1}, {4, 2, -1})}
         ' With a pause between the photos, the window answers the clicks at once.
-        Avvia(W, f(0), f(7), Titolo, 1)
+        Avvia(W, f(0), f(8), Titolo, 1)
         ' The same photo again: White passed.
         Assert.Equal("No moves found.", Anomalia(W))
         Assert.Equal("White passed", W.Esegui(Function() W.Form.cmdPasso.Text))
         Rispondi(W, Function() W.Form.cmdPasso)
+        ' A photo without the board is discarded: the grid goes back to the last good photo.
+        Dim Griglia = CType(W.Campo("Goban"), Point(,)).Clone()
+        Anomalia(W)
+        Rispondi(W, Function() W.Form.cmdScarta)
+        Assert.Equal(Griglia, W.Campo("Goban"))
         ' Two black stones: move, White's pass, move.
         Assert.Equal("Two moves found, both of Black: C3 and G7", Anomalia(W))
         Rispondi(W, Function() W.Form.cmdMossa1PassoMossa2)
@@ -145,8 +151,8 @@ Public Class ElaborazioneTest
         W.Esegui(Sub() W.Chiama("cmdArresta_MouseDown", W.Form.cmdArresta, New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0)))
         Fine(W)
         Dim Fermata As Integer = CInt(W.Campo("NumeroAttuale"))
-        Assert.True(Fermata < 7)
+        Assert.True(Fermata < 8)
         Assert.Equal(Fermata, W.Esegui(Function() W.Form.trbMosse.Maximum))
-        Assert.Equal(7 + Fermata - 4, Mosse(W).Length)
+        Assert.Equal(7 + Fermata - 5, Mosse(W).Length)
     End Sub
 End Class

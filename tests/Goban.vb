@@ -36,6 +36,13 @@ Public Module Goban
         Return bmp
     End Function
 
+    ''' <summary>A photo taken with the board out of the picture.</summary>
+    Public Function Nascosto(Cartella As String, Nome As String) As String
+        Spostamento = New Point(2000, 2000)
+        Nascosto = Salva(Cartella, Nome)
+        Spostamento = Point.Empty
+    End Function
+
     ''' <summary>Saves the photo as JPEG and returns its path.</summary>
     Public Function Salva(Cartella As String, Nome As String, ParamArray Pietre As Integer()()) As String
         Directory.CreateDirectory(Cartella)
