@@ -375,6 +375,8 @@ OpenSGF_Error:
         Do While InStr(pos + 1, txtPrimoFile.Text, "\") > 0
             pos = InStr(pos + 1, txtPrimoFile.Text, "\")
         Loop
+        ' Under Mono a chosen or dropped file has "/" separators: the files go beside it all the same.
+        pos = Math.Max(pos, InStrRev(txtPrimoFile.Text, "/"))
 
         ' Later checks override earlier ones, so the priority is title, then event (with round,
         ' e.g. "Open - 3"), then place/date, then players, then "PhotoKifu".

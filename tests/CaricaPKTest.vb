@@ -10,7 +10,7 @@ Public Class CaricaPKTest
     Public Sub RiprendeLAnalisiSalvata()
         Dim c As String = Path.Combine(Path.GetTempPath(), "pkp" & Now.Ticks), Titolo As String = "P" & Now.Ticks
         ElaborazioneTest.Sequenza(c)
-        ' Paths as Windows writes them: the outputs go beside the photos.
+        ' Paths as Windows writes them (MONO_IOMAP): the outputs go beside the photos.
         ElaborazioneTest.Avvia(W, c & "\IMG1.jpg", c & "\IMG10.jpg", Titolo)
         ElaborazioneTest.Anomalia(W)
         Dim Griglia = CType(W.Campo("Goban"), Point(,)).Clone()

@@ -87,8 +87,7 @@ Public Class ElaborazioneTest
         Next
         Dim Risultati As String = Fine(W)
         Assert.Equal({"001. B: C7", "002. W: G3", "003. B: G7", "004. W: C3", "005. B: E5", "006. W: E3"}, Mosse(W))
-        Dim Cartella As String = CStr(W.Esegui(Function() HomePath)).TrimEnd("\"c)
-        Dim Scritti() As String = Directory.GetFiles(Cartella, Titolo & "*")
+        Dim Scritti() As String = Directory.GetFiles(c, Titolo & "*")
         Assert.Contains(Scritti, Function(n) n.EndsWith(".sgf"))
         Assert.Contains(Scritti, Function(n) n.EndsWith(".png"))
         Assert.Equal(2, Scritti.Count(Function(n) n.EndsWith(".pk")))
