@@ -49,10 +49,7 @@ Partial Public Class frmMain
         k += 4
 
         Files = ElencoFoto(Cartella)
-        ReDim Partita.Ins(999, R_TerzaSeq4 - 1) : ReDim Partita.NomeFile(999)
-        ReDim Partita.Precedenti(999) : ReDim Partita.Quante(999)
-        ReDim Partita.Stones(18, 18, 1000)
-        ReDim Partita.Vertici(1, 1, 999)
+        DimensionaPartita()
         lstMosse.Rows.Clear()
         CalcolaHoshi()
         ' Handicap stones placed as such are unnumbered rows.

@@ -22,10 +22,7 @@ Partial Public Class frmMain
             Numero2 = Math.Min(Numero2, 999)
 
             lstMosse.Rows.Clear()
-            ReDim Partita.Ins(999, R_TerzaSeq4 - 1) : ReDim Partita.NomeFile(999)
-            ReDim Partita.Precedenti(999) : ReDim Partita.Quante(999)
-            ReDim Partita.Stones(18, 18, 1000)
-            ReDim Partita.Vertici(1, 1, 999)
+            DimensionaPartita()
             NxN = -1 : NN1 = -1
             Hoshi = "" : HandicapSGF = "" : BiancheSGF = "" : SpaziaturaHT = False : Anomalia = False : EvitareAMR = False
             Semaforo = 1 : Risposta = R_Nessuna : Mosse = 1 : MossaAttuale = 1 : Foto = 0 : Cronometro = Now

@@ -295,8 +295,14 @@ Partial Public Class frmMain
         InitializeComponent()
         ' The arrays exist before the handles are made: under Mono, making lstMosse's handle
         ' already raises CellLeave, which reads Partita.
-        ' Per-photo arrays hold photos 0 to 999. Stones holds a 19x19 board for each of 1001
-        ' entries.
+        DimensionaPartita()
+    End Sub
+
+    ''' <summary>
+    ''' Per-photo arrays hold photos 0 to 999. Stones holds a 19x19 board for each of 1001
+    ''' entries.
+    ''' </summary>
+    Private Sub DimensionaPartita()
         ReDim Partita.Ins(999, R_TerzaSeq4 - 1) : ReDim Partita.NomeFile(999)
         ReDim Partita.Precedenti(999) : ReDim Partita.Quante(999)
         ReDim Partita.Stones(18, 18, 1000)
