@@ -30,6 +30,14 @@ Public Class GestoriTest
         Assert.Equal(p2, W.Esegui(Function() W.Form.txtUltimoFile.Text))
         Assert.True(W.Esegui(Function() W.Form.cmdElabora.Enabled))
         Assert.Equal(ChrW(0), Premi("txtFile_KeyPress", W.Form.txtPrimoFile, "*"c))
+        ' A double click opens the file dialog with the first file's filter (analyses too).
+        Dim Aperte As Integer = W.Esegui(Function() Application.OpenForms.Count)
+        W.Avvia(Sub() W.Chiama("txtPrimoFile_DoubleClick", W.Form.txtPrimoFile, EventArgs.Empty))
+        W.Attendi(Function() Application.OpenForms.Count > Aperte, 30)
+        Assert.Equal("JPEG images|*.jpg;*.jpeg|PhotoKifu analyses|*.pk|All files|*.*", W.Esegui(Function() W.Form.dlgBrowser.Filter))
+        W.Esegui(Sub() Application.OpenForms(Application.OpenForms.Count - 1).Close())
+        W.Attendi(Function() Application.OpenForms.Count = Aperte, 30)
+        Assert.Equal(p1, W.Esegui(Function() W.Form.txtPrimoFile.Text))
         W.Esegui(Sub()
                      W.Form.txtPrimoFile.Text = "" : W.Form.txtUltimoFile.Text = ""
                  End Sub)
