@@ -156,6 +156,9 @@ Public Class GestoriTest
         W.Esegui(Sub() W.Chiama("picStones_MouseDown", W.Form.picStones, New MouseEventArgs(MouseButtons.Left, 1, W.Form.picStones.Width \ 2 + 5, W.Form.picStones.Height \ 2, 0)))
         Dim g2 = CType(W.Campo("Goban"), Point(,))
         Assert.Equal(Centro + New Size(1, 0), g2(0, 0))
+        ' The pointer leaves the photo before the calibration ends, as the user's does.
+        W.Esegui(Sub() Cursor.Position = New Point(0, 0))
+        Threading.Thread.Sleep(300)
         W.Esegui(Sub()
                      W.Form.cmdConferma.Visible = False
                      W.Form.cmdConferma.BackColor = SystemColors.Control
