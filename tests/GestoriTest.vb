@@ -136,6 +136,8 @@ Public Class GestoriTest
         W.Chiama("LoadFoto", f, True)
         Assert.True(CBool(W.Chiama("H2CercaGoban", True)))
         W.Esegui(Sub()
+                     ' As the run prepares the calibration: the mini goban of the photo, then the grid.
+                     W.Chiama("InizializzaMiniGoban") : W.Chiama("DisegnaMiniGoban", 0, -1, -1, True)
                      W.Chiama("DisegnaGrigliaCalibrazione", True, False)
                      W.Form.cmdConferma.BackColor = SystemColors.Control
                      W.Form.cmdConferma.Visible = True
@@ -147,6 +149,8 @@ Public Class GestoriTest
         W.Esegui(Sub()
                      Cursor.Position = W.Form.picFoto.PointToScreen(Punto)
                      W.Chiama("picFoto_Click", W.Form.picFoto, EventArgs.Empty)
+                     ' The pointer goes into the frozen magnifier, which stays.
+                     Cursor.Position = W.Form.picStones.PointToScreen(New Point(W.Form.picStones.Width \ 2, W.Form.picStones.Height \ 2))
                  End Sub)
         Dim g = CType(W.Campo("Goban"), Point(,))
         Assert.True(Math.Abs(g(0, 0).X - Bersaglio.X) <= 2 And Math.Abs(g(0, 0).Y - Bersaglio.Y) <= 2, g(0, 0).ToString)
@@ -156,9 +160,7 @@ Public Class GestoriTest
         W.Esegui(Sub() W.Chiama("picStones_MouseDown", W.Form.picStones, New MouseEventArgs(MouseButtons.Left, 1, W.Form.picStones.Width \ 2 + 5, W.Form.picStones.Height \ 2, 0)))
         Dim g2 = CType(W.Campo("Goban"), Point(,))
         Assert.Equal(Centro + New Size(1, 0), g2(0, 0))
-        ' The pointer leaves the photo before the calibration ends, as the user's does.
         W.Esegui(Sub() Cursor.Position = New Point(0, 0))
-        Threading.Thread.Sleep(300)
         W.Esegui(Sub()
                      W.Form.cmdConferma.Visible = False
                      W.Form.cmdConferma.BackColor = SystemColors.Control
