@@ -14,6 +14,8 @@ Public Class Finestra
     Public Sub New()
         Dim Pronta As New ManualResetEvent(False)
         Filo = New Thread(Sub()
+                              ' The pointer starts away from the window: the tests move it where they need it.
+                              Cursor.Position = New Point(0, 0)
                               Form = New frmMain()
                               Form.Show()
                               Pronta.Set()
