@@ -290,7 +290,7 @@ L1:
         ' si scrivono le informazioni generali sulla partita
         If txtBianco.Text <> "" Then
             Stringa = "PW[" & txtBianco.Text & "]"
-            If cboRankBianco.SelectedIndex > 0 Then
+            If cboRankBianco.SelectedIndex >= 0 Then
                 Stringa = Stringa & "WR[" & cboRankBianco.Text & "]"
             End If
             OutFile.WriteLine(Stringa)
@@ -302,7 +302,7 @@ L1:
         End If
         If txtNero.Text <> "" Then
             Stringa = "PB[" & txtNero.Text & "]"
-            If cboRankNero.SelectedIndex > 0 Then
+            If cboRankNero.SelectedIndex >= 0 Then
                 Stringa = Stringa & "BR[" & cboRankNero.Text & "]"
             End If
             OutFile.WriteLine(Stringa)

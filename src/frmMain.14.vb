@@ -206,7 +206,7 @@ Partial Public Class frmMain
         lblTurno.Text = D("Round:", Lingua)
         lblTitolo.Text = D("Game name:", Lingua)
         lstMosse.Columns(0).HeaderText = D("  N.", Lingua)
-        lstMosse.Columns(1).HeaderText = D("Move", Lingua)
+        lstMosse.Columns(1).HeaderText = D("Move", Lingua) : lstMosse.Invalidate()
 
         tipInfo.SetToolTip(cmdAggiungi, D("Load SGF file", Lingua))
         tipInfo.SetToolTip(cmdTogli, D("Remove selected row", Lingua))

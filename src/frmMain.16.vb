@@ -92,7 +92,9 @@ Partial Public Class frmMain
         Dim w(4), x As Integer
 
         ' DR holds the design-time positions and widths taken in frmMain_Load; x is the width
-        ' gained since then. The two must use the same DR indices.
+        ' gained since then. The two must use the same DR indices. Before Load (Mono scales the
+        ' form for its font in InitializeComponent) there is nothing to add to.
+        If DR(0) = 0 Then Exit Sub
         x = fraInformazioni.Width - DR(0)
         w(0) = x \ 3 : w(1) = x \ 6 : w(2) = x \ 3
         ' The last column takes the remainder so no pixel is lost to integer division: with x =
@@ -300,7 +302,7 @@ Partial Public Class frmMain
                 If Status <> "Kifu" Then
                     Cursor = Cursors.WaitCursor
                     If Status = "Pause" Or Status = "Error" Then j -= 1
-                    picFoto.Image.Save(NomeFileNuovo(HomePath & "temp\Snapshot [" & D("Photo ", -1) & Format(j, ""), ".png"), System.Drawing.Imaging.ImageFormat.Png)
+                    picFoto.Image.Save(NomeFileNuovo(HomePath & "temp\Snapshot [" & D("Photo ", -1) & Format(j, ""), ".png").Replace("\", IO.Path.DirectorySeparatorChar), System.Drawing.Imaging.ImageFormat.Png)
                 Else
                     Beep()
                 End If
@@ -461,8 +463,8 @@ Partial Public Class frmMain
 
     Private Sub lstMosse_CellContentClick(sender As Object, e As System.Windows.Forms.DataGridViewCellEventArgs) Handles lstMosse.CellContentClick
         If e.ColumnIndex <> 0 And e.RowIndex >= 0 Then
-            ' Every column except 0 becomes editable on click.
-            lstMosse(e.ColumnIndex, e.RowIndex).ReadOnly = False
+            ' Every column except 0 becomes editable on click (Mono's grid reads the column's flag).
+            lstMosse(e.ColumnIndex, e.RowIndex).ReadOnly = False : lstMosse.Columns(e.ColumnIndex).ReadOnly = False
             lstMosse.BeginEdit(True)
         End If
     End Sub

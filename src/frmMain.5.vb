@@ -257,7 +257,7 @@ Partial Public Class frmMain
 
         ' Errors from the save or the reload are ignored.
         On Error Resume Next
-        picFoto.Image.Save(HomePath & "temp\PseudoFoto.png", System.Drawing.Imaging.ImageFormat.Png)
+        picFoto.Image.Save((HomePath & "temp\PseudoFoto.png").Replace("\", IO.Path.DirectorySeparatorChar), System.Drawing.Imaging.ImageFormat.Png)
         FileAttuale = New Emgu.CV.Image(Of Bgr, [Byte])(HomePath & "temp\PseudoFoto.png")
         On Error GoTo 0
 

@@ -328,7 +328,7 @@ OpenSGF_Error:
                     ' If no label matches, i ends one past the loop and the extra last row is
                     ' selected.
                     For i = 0 To .Rows.Count - 2
-                        If CStr(.Item(0, i).Value) = Format(m, "000") + "." Then Exit For
+                        If CStr(.Item(0, i).Value) = Format(m, "  000") + "." Then Exit For
                     Next
                     .CurrentCell = .Rows(i).Cells(1)
                     .FirstDisplayedScrollingRowIndex = i

@@ -49,6 +49,12 @@ Partial Public Class frmMain
         k += 4
 
         Files = ElencoFoto(Cartella)
+        If UBound(Files) < Elaborate Then
+            ' The photos are no longer beside the analysis.
+            MsgBox(D("It is impossible to load the file:", -1) + vbCrLf + """" + FilePK + """", MsgBoxStyle.Exclamation, "PhotoKifu")
+            ResetGlobale()
+            Exit Sub
+        End If
         DimensionaPartita()
         lstMosse.Rows.Clear()
         CalcolaHoshi()
@@ -100,12 +106,13 @@ Partial Public Class frmMain
         Loop
 
         Numero = Elaborate : NumeroAttuale = Elaborate
-        Mosse = Partita.Precedenti(Numero) + Partita.Quante(Numero) + 1 : MossaAttuale = Mosse
+        Mosse = Partita.Precedenti(Numero) + Partita.Quante(Numero) + 1 : MossaAttuale = Mosse - 1
         Anomalia = False : Semaforo = 1 : Risposta = R_Nessuna : Foto = 0 : Cronometro = Now
 
         ' The grid of the photo reached, as cmdConferma_Click sets it up.
         EvitareAMR = True
         LoadFoto(Files(Numero))
+        FotoRettRosso = FileAttuale.Clone
         For x As Integer = 0 To 1
             For y As Integer = 0 To 1
                 Goban(x * NN1, y * NN1) = Partita.Vertici(x, y, Numero)

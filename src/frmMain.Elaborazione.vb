@@ -12,9 +12,10 @@ Partial Public Class frmMain
         Dim Mossa(3) As Point, N As Integer, Suicidio As Point
 
         If CaricatoPK Then
-            ' The loader restored Files, Partita, the list, the grid and the counters.
+            ' The loader restored Files, Partita, the list, the grid and the counters. A photo
+            ' saved at an anomaly has no moves yet: it is analysed again.
             CaricatoPK = False
-            NumeroOK = NumeroAttuale + 1
+            NumeroOK = NumeroAttuale + If(Partita.Quante(NumeroAttuale) = 0 And NumeroAttuale >= NumeroOK, 0, 1)
         Else
             Files = ElencoFoto(Path.GetDirectoryName(txtPrimoFile.Text))
             Numero1 = Array.FindIndex(Files, Function(f) String.Equals(Path.GetFileName(f), Path.GetFileName(txtPrimoFile.Text), StringComparison.OrdinalIgnoreCase))
@@ -58,7 +59,7 @@ Partial Public Class frmMain
                     Application.DoEvents() : Thread.Sleep(R_Scarta)
                 Loop
                 ' The list may have been edited during the pause.
-                Numero = NumeroAttuale + 1 : Mosse = MossaAttuale
+                Numero = NumeroAttuale + 1 : Mosse = MossaAttuale + 1
                 Enabler(False, False) : Status = "Run" : Continue Do
             End If
             If Semaforo = Rosso Then
@@ -88,8 +89,8 @@ Partial Public Class frmMain
             ' After the answer the run goes on with the next photo, or analyses this one again.
             If (N <> 1 Or Suicidio <> Passo) AndAlso GestioneAnomalia(N, Mossa, Suicidio) = R_Rianalizza Then Continue Do
 
-            ' f. Redraw and wait.
-            MossaAttuale = Mosse
+            ' f. Redraw and wait. MossaAttuale is the last move of the photo reached.
+            MossaAttuale = Mosse - 1
             If chkMostraFoto.Checked Then DisegnaDecorazioniGoban(chkDecorazioni.Checked, True)
             DisegnaMiniGoban(Numero)
             Foto += 1
