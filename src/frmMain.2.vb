@@ -18,6 +18,8 @@ Partial Public Class frmMain
             RR(I) = 1
             Ts = False
             V(I) = AMRVertice(I, RR(I), Tolleranze, Ts, False)
+            ' The window reads cmdArresta and ticks its countdown while a photo is worked on.
+            Application.DoEvents()
             If Ts Then VS = VS & Format(I, "")
             dbgSt &= ";" & Format(CInt(100 * RR(I)), "")
         Next I

@@ -13,12 +13,16 @@ Partial Public Class frmMain
         Dim difference As Image(Of Bgr, Byte)
 
         CvInvoke.GaussianBlur(img, gaussian3, New Size(0, 0), 1)
+        ' The window reads cmdArresta and ticks its countdown while a photo is worked on.
+        Application.DoEvents()
         CvInvoke.GaussianBlur(img, gaussian5, New Size(0, 0), 3)
+        Application.DoEvents()
 
         ' Evaluated left to right, mid-grey plus half the fine blur stays within a byte, and
         ' subtracting half the broad blur leaves it above zero, so the signed difference survives
         ' without clipping.
         difference = grigio + gaussian3 / 2 - gaussian5 / 2
+        Application.DoEvents()
         CvInvoke.GaussianBlur(difference, difference, New Size(3, 3), 0)
         If (difference.Width > LatoMax) Or (difference.Height > LatoMax) Then difference = difference.Resize((Math.Min(LatoMax / difference.Width, LatoMax / difference.Height)), Inter.Area)
         ' After inversion, pixels at or below 125 become 255, so only points where the fine blur

@@ -73,6 +73,7 @@ Partial Public Class frmMain
             lblStatus.Text = D("Photo ### (out of #T#)", -1).Replace("###", Format(Numero - Numero1 + 1)).Replace("#T#", Format(Numero2 - Numero1 + 1)) &
                 " " & D("Looking for player's moves.", -1)
             prbWork.Value = Numero : trbMosse.Value = Math.Min(Math.Max(Numero, trbMosse.Minimum), trbMosse.Maximum)
+            Application.DoEvents()
 
             ' c. The frame starts again from the position of the previous photo.
             PuliziaFotogramma(Numero)
@@ -188,7 +189,8 @@ Partial Public Class frmMain
         End If
 
         ' An empty point whose ring of edges scores over 2/3 holds a stone: Black when its luma is
-        ' below the mean luma of the empty points.
+        ' clearly below the mean luma of the empty points, White when clearly above (a third of
+        ' the way to black or to white); with the luma of the empty board it is no stone.
         Dim Luma(NN1, NN1) As Double, Media As Double = 0, Vuote As Integer = 0
         For x As Integer = 0 To NN1
             For y As Integer = 0 To NN1
@@ -201,15 +203,18 @@ Partial Public Class frmMain
                     End If
                 End If
             Next y
+            Application.DoEvents()
         Next x
         If Vuote > 0 Then Media /= Vuote
         Dim NuoveNere As Integer = 0
-        For Each p As Point In Nuove
-            If Luma(p.X, p.Y) < Media Then
+        For Each p As Point In Nuove.ToArray()
+            If Luma(p.X, p.Y) < Media * 2 / 3 Then
                 Colori.Add(1) : NuoveNere += 1
                 If InStr(Hoshi, ChrW(97 + p.X) & ChrW(97 + p.Y)) = 0 Then Jap = False
-            Else
+            ElseIf Luma(p.X, p.Y) > Media + (255 - Media) / 3 Then
                 Colori.Add(-1)
+            Else
+                Nuove.Remove(p)
             End If
         Next
 

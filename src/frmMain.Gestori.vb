@@ -92,8 +92,11 @@ Partial Public Class frmMain
     End Sub
 
     Private Sub tmrArresta_Tick(sender As Object, e As EventArgs) Handles tmrArresta.Tick
-        ' Hold-to-stop: cmdArresta counts -5 up to 0, then the run is stopped.
-        Dim n As Integer = CInt(Val(cmdArresta.Text)) + 1
+        ' Hold-to-stop: cmdArresta counts -5 up to 0, one step an interval since the press (a busy
+        ' run may tick late), then the run is stopped.
+        Static Premuto As DateTime
+        If cmdArresta.Text = "-5" Then Premuto = Now.AddMilliseconds(-tmrArresta.Interval)
+        Dim n As Integer = Math.Max(CInt(Val(cmdArresta.Text)) + 1, -5 + CInt(Int((Now - Premuto).TotalMilliseconds / tmrArresta.Interval)))
         If n >= 0 Then
             tmrArresta.Enabled = False : cmdArresta.Text = ""
             Semaforo = Rosso
