@@ -1,10 +1,6 @@
 ''' <summary>The program starts: resources, settings and translated texts.</summary>
-<Collection("Finestra")>
 Public Class AvvioTest
-    Private ReadOnly W As Finestra
-    Public Sub New(w As Finestra)
-        Me.W = w
-    End Sub
+    Inherits ConFinestra
 
     <Fact>
     Public Sub SiAvviaConRisorseImpostazioniETesti()

@@ -1,10 +1,6 @@
 ''' <summary>The processing loop, from cmdElabora with the grid confirmed, as the user runs it.</summary>
-<Collection("Finestra")>
 Public Class ElaborazioneTest
-    Private ReadOnly W As Finestra
-    Public Sub New(w As Finestra)
-        Me.W = w
-    End Sub
+    Inherits ConFinestra
 
     ''' <summary>A run from the Start state: the grid is confirmed as it is found.</summary>
     Public Shared Sub Avvia(W As Finestra, Primo As String, Ultimo As String, Titolo As String, Optional Pausa As Integer = 0)

@@ -13,6 +13,9 @@ Public Class Finestra
 
     Public Sub New()
         Dim Pronta As New ManualResetEvent(False)
+        ' As a program just started: no dictionary yet, English, no settings file.
+        DictIT.Clear() : L = en
+        File.Delete(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "PhotoKifu.ini"))
         Filo = New Thread(Sub()
                               ' The pointer starts away from the window: the tests move it where they need it.
                               Cursor.Position = New Point(0, 0)
@@ -72,13 +75,20 @@ Public Class Finestra
                End Sub)
     End Sub
 
+    ''' <summary>The window goes without its close (which ends the program).</summary>
     Public Sub Dispose() Implements IDisposable.Dispose
-        Esegui(Sub() Application.ExitThread())
+        Esegui(Sub()
+                   Form.Dispose()
+                   Application.ExitThread()
+               End Sub)
     End Sub
 End Class
 
-''' <summary>One window for every test of the collection, as one program instance.</summary>
-<CollectionDefinition("Finestra")>
-Public Class CollezioneFinestra
-    Implements ICollectionFixture(Of Finestra)
+''' <summary>Each test begins in a window of its own, as the program opens it.</summary>
+Public MustInherit Class ConFinestra
+    Implements IDisposable
+    Protected ReadOnly W As New Finestra()
+    Public Sub Dispose() Implements IDisposable.Dispose
+        W.Dispose()
+    End Sub
 End Class

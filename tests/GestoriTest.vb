@@ -1,10 +1,6 @@
 ''' <summary>The handlers of the main window, run as a user runs them.</summary>
-<Collection("Finestra")>
 Public Class GestoriTest
-    Private ReadOnly W As Finestra
-    Public Sub New(w As Finestra)
-        Me.W = w
-    End Sub
+    Inherits ConFinestra
 
     Private Function Premi(gestore As String, t As Control, c As Char) As Char
         Dim e As New KeyPressEventArgs(c)

@@ -3,12 +3,8 @@
 ''' pair), follows it from photo to photo (template matching) and scores its points (the Canny
 ''' ring of ValoreHoughQ).
 ''' </summary>
-<Collection("Finestra")>
 Public Class GrigliaTest
-    Private ReadOnly W As Finestra
-    Public Sub New(w As Finestra)
-        Me.W = w
-    End Sub
+    Inherits ConFinestra
 
     Private Function Angoli() As Point()
         Dim g = CType(W.Campo("Goban"), Point(,)), n As Integer = CInt(W.Campo("NN1"))

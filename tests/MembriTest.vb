@@ -1,10 +1,6 @@
 ''' <summary>The geometry, the flat frames, the About box and the natural order of the photos.</summary>
-<Collection("Finestra")>
 Public Class MembriTest
-    Private ReadOnly W As Finestra
-    Public Sub New(w As Finestra)
-        Me.W = w
-    End Sub
+    Inherits ConFinestra
 
     <Fact>
     Public Sub DuRetteIncrociaEParallele()
