@@ -90,13 +90,43 @@ Public Class ElaborazioneTest
         Dim Sgf As String = File.ReadAllText(Scritti.First(Function(n) n.EndsWith(".sgf")))
         Assert.Contains(";B[cc];W[gg];B[gc];W[cg];B[ee];W[eg]", Sgf)
         Assert.Contains("5 pictures has been examined making a total of 6 moves.", Risultati)
-        ' The photo slider goes to a photo with its position.
+        ' The photo slider goes to a photo with its position and its move's row.
         W.Esegui(Sub()
                      W.Form.trbMosse.Value = 2
                      W.Chiama("trbMosse_Scroll", W.Form.trbMosse, EventArgs.Empty)
                  End Sub)
         Assert.EndsWith("IMG3.jpg - PhotoKifu by Sample Author & Other Author", W.Esegui(Function() W.Form.Text))
         Assert.Equal(2, CInt(W.Esegui(Function() W.Form.picStones.Tag)))
+        Assert.Equal(1, W.Esegui(Function() W.Form.lstMosse.CurrentCell.RowIndex))
+
+        ' Editing the list: a bad point is refused, a good one moves the stone; a row added is a move.
+        Modifica(5, "W: Z99")
+        Assert.False(W.Esegui(Function() W.Form.cmdCreate.Enabled))
+        Modifica(5, "W: D2")
+        Assert.True(W.Esegui(Function() W.Form.cmdCreate.Enabled))
+        W.Esegui(Sub()
+                     W.Form.lstMosse.CurrentCell = W.Form.lstMosse(1, 6)
+                     W.Form.cmdAggiungi.PerformClick()
+                 End Sub)
+        Modifica(6, "B: F2")
+        ' cmdCreate names the files after the moves of the game.
+        W.Avvia(Sub() W.Form.cmdCreate.PerformClick())
+        Fine(W)
+        Sgf = File.ReadAllText(Path.Combine(c, Titolo & " [007].sgf"))
+        Assert.Contains(";B[cc];W[gg];B[gc];W[cg];B[ee];W[dh];B[fh])", Sgf)
+    End Sub
+
+    ''' <summary>A click on the cell of row r, then t typed in it.</summary>
+    Private Sub Modifica(r As Integer, t As String)
+        W.Esegui(Sub()
+                     W.Form.lstMosse.CurrentCell = W.Form.lstMosse(1, r)
+                     W.Chiama("lstMosse_CellContentClick", W.Form.lstMosse, New DataGridViewCellEventArgs(1, r))
+                 End Sub)
+        Assert.True(W.Esegui(Function() W.Form.lstMosse.IsCurrentCellInEditMode))
+        W.Esegui(Sub()
+                     W.Form.lstMosse.EditingControl.Text = t
+                     W.Form.lstMosse.EndEdit()
+                 End Sub)
     End Sub
 
     <Fact>
