@@ -19,6 +19,16 @@ Public Class AvvioTest
                      Assert.True(m.GetPixel(20 + 13 * 16 + 6, 20 + 13 * 3 + 6).GetBrightness < 0.2)
                  End Sub)
 
+        ' The game details keep their places (scaled for the font): no box under another, all inside the frame.
+        W.Esegui(Sub()
+                     Dim Caselle = W.Form.fraInformazioni.Controls.Cast(Of Control)().Where(Function(k) TypeOf k Is TextBox Or TypeOf k Is ComboBox).ToList()
+                     Assert.True(Caselle.Count >= 17)
+                     For Each a As Control In Caselle
+                         Assert.True(New Rectangle(Point.Empty, W.Form.fraInformazioni.Size).Contains(a.Bounds), a.Name)
+                         Assert.DoesNotContain(Caselle, Function(b) b IsNot a AndAlso b.Bounds.IntersectsWith(a.Bounds))
+                     Next
+                 End Sub)
+
         ' Settings: the header SaveINI writes is the one LoadINI accepts, so a valid file is not
         ' rewritten (SaveINI would write "Width=8.5").
         Dim ini As String = Path.Combine(CStr(W.Esegui(Function() HomePath)).TrimEnd("\"c), "PhotoKifu.ini")

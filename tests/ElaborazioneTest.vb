@@ -116,6 +116,26 @@ Public Class ElaborazioneTest
         Assert.Contains(";B[cc];W[gg];B[gc];W[cg];B[ee];W[dh];B[fh])", Sgf)
     End Sub
 
+    <Fact>
+    Public Sub PrimePietreEArrestoDuranteUnaFoto()
+        Dim c As String = Path.Combine(Path.GetTempPath(), "pkt" & Now.Ticks), f() As String
+        ' A 19x19 board, 48 pixels a line: the points beside the first stones are empty.
+        Lato = 19 : Passo = 48
+        Try
+            f = {Salva(c, "IMG1.jpg"), Salva(c, "IMG2.jpg", {3, 15, 1}), Salva(c, "IMG3.jpg", {3, 15, 1}, {15, 3, -1}),
+                Salva(c, "IMG4.jpg", {3, 15, 1}, {15, 3, -1}, {15, 15, 1})}
+        Finally
+            Lato = 9 : Passo = 56
+        End Try
+        Avvia(W, f(0), f(3), "T" & Now.Ticks)
+        ' cmdArresta held, at the default pause, while the third photo is worked on.
+        W.Attendi(Function() CInt(W.Campo("NumeroAttuale")) = 2)
+        W.Esegui(Sub() W.Chiama("cmdArresta_MouseDown", W.Form.cmdArresta, New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0)))
+        Fine(W)
+        Assert.Equal({"001. B: D4", "002. W: Q16"}, Mosse(W))
+        Assert.Equal(2, W.Esegui(Function() W.Form.trbMosse.Maximum))
+    End Sub
+
     ''' <summary>A click on the cell of row r, then t typed in it.</summary>
     Private Sub Modifica(r As Integer, t As String)
         W.Esegui(Sub()

@@ -2,13 +2,13 @@ Imports System.Drawing.Drawing2D
 
 ''' <summary>Photos of a Go board drawn with System.Drawing, as a camera above the board sees it.</summary>
 Public Module Goban
-    Public Const Lato As Integer = 9
-    Public Const Passo As Integer = 56
+    Public Lato As Integer = 9
+    Public Passo As Integer = 56
     Public Const Margine As Integer = 150
     ''' <summary>Where the camera moved: the whole picture shifts by this.</summary>
     Public Spostamento As Point
 
-    ''' <summary>The photo of a 9x9 board with the given stones: (x, y, 1 black / -1 white).</summary>
+    ''' <summary>The photo of a Lato x Lato board with the given stones: (x, y, 1 black / -1 white).</summary>
     Public Function Foto(ParamArray Pietre As Integer()()) As Bitmap
         Dim bmp As New Bitmap(2 * Margine + (Lato - 1) * Passo, 2 * Margine + (Lato - 1) * Passo - 60)
         Using g As Graphics = Graphics.FromImage(bmp)
@@ -24,7 +24,8 @@ Public Module Goban
                 Next
             End Using
             For Each s As Integer() In Pietre
-                Dim r As New Rectangle(Margine + s(0) * Passo - 26, Margine - 30 + s(1) * Passo - 26, 52, 52)
+                Dim d As Integer = Passo * 26 \ 56
+                Dim r As New Rectangle(Margine + s(0) * Passo - d, Margine - 30 + s(1) * Passo - d, 2 * d, 2 * d)
                 If s(2) = 1 Then
                     g.FillEllipse(New SolidBrush(Color.FromArgb(25, 25, 25)), r)
                 Else
