@@ -186,6 +186,18 @@ Public Class ElaborazioneTest
         Dim Raggiunta As Integer = CInt(W.Campo("NumeroAttuale"))
         Threading.Thread.Sleep(1000)
         Assert.Equal(Raggiunta, CInt(W.Campo("NumeroAttuale")))
+        ' Browsing the photos at the pause: each button and the slider show a photo and its mini goban.
+        For Each b In {("cmdSX", Raggiunta - 1), ("cmdSX", Raggiunta - 2), ("cmdDX", Raggiunta - 1), ("trbMosse", Raggiunta - 3), ("cmd0", Raggiunta)}
+            W.Esegui(Sub()
+                         If b.Item1 = "trbMosse" Then
+                             W.Form.trbMosse.Value = b.Item2 : W.Chiama("trbMosse_Scroll", W.Form.trbMosse, EventArgs.Empty)
+                         Else
+                             CType(W.Form.Controls.Find(b.Item1, True)(0), Button).PerformClick()
+                         End If
+                     End Sub)
+            Assert.Equal(b.Item2, CInt(W.Esegui(Function() W.Form.picStones.Tag)))
+            Assert.Contains(Path.GetFileName(f(b.Item2)) & " - PhotoKifu", W.Esegui(Function() W.Form.Text))
+        Next
         Assert.True(W.Esegui(Function() W.Form.cmdElabora.Enabled))
         W.Esegui(Sub() W.Form.cmdElabora.PerformClick())
         W.Attendi(Function() CInt(W.Campo("NumeroAttuale")) > Raggiunta)

@@ -2,32 +2,40 @@ Imports System.Reflection
 Imports System.Threading
 
 ''' <summary>
-''' The main window as the program opens it: frmMain shown on a thread of its own with a message
-''' loop. Tests act on it through Esegui (on that thread) and reach private members by reflection.
+''' The main window as the program opens it: frmMain shown on the one thread of the windows,
+''' which keeps a message loop as the program does. Tests act on it through Esegui (on that
+''' thread) and reach private members by reflection.
 ''' </summary>
 Public Class Finestra
     Implements IDisposable
 
     Public Form As frmMain
-    Private ReadOnly Filo As Thread
+    ''' <summary>A control of the windows' thread, for the calls made before a window exists.</summary>
+    Private Shared Ancora As Control
 
     Public Sub New()
-        Dim Pronta As New ManualResetEvent(False)
+        If Ancora Is Nothing Then
+            Dim Pronta As New ManualResetEvent(False)
+            Dim Filo As New Thread(Sub()
+                                       Ancora = New Control()
+                                       Ancora.CreateControl()
+                                       Pronta.Set()
+                                       Application.Run()
+                                   End Sub)
+            Filo.SetApartmentState(ApartmentState.STA)
+            Filo.IsBackground = True
+            Filo.Start()
+            Pronta.WaitOne()
+        End If
         ' As a program just started: no dictionary yet, English, no settings file.
         DictIT.Clear() : L = en
         File.Delete(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "PhotoKifu.ini"))
-        Filo = New Thread(Sub()
-                              ' The pointer starts away from the window: the tests move it where they need it.
-                              Cursor.Position = New Point(0, 0)
-                              Form = New frmMain()
-                              Form.Show()
-                              Pronta.Set()
-                              Application.Run()
-                          End Sub)
-        Filo.SetApartmentState(ApartmentState.STA)
-        Filo.IsBackground = True
-        Filo.Start()
-        Pronta.WaitOne()
+        Ancora.Invoke(New MethodInvoker(Sub()
+                                            ' The pointer starts away from the window: the tests move it where they need it.
+                                            Cursor.Position = New Point(0, 0)
+                                            Form = New frmMain()
+                                            Form.Show()
+                                        End Sub))
     End Sub
 
     Public Function Esegui(Of T)(f As Func(Of T)) As T
@@ -77,10 +85,7 @@ Public Class Finestra
 
     ''' <summary>The window goes without its close (which ends the program).</summary>
     Public Sub Dispose() Implements IDisposable.Dispose
-        Esegui(Sub()
-                   Form.Dispose()
-                   Application.ExitThread()
-               End Sub)
+        Esegui(Sub() Form.Dispose())
     End Sub
 End Class
 
