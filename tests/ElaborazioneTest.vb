@@ -136,6 +136,20 @@ Public Class ElaborazioneTest
         Assert.Equal(2, W.Esegui(Function() W.Form.trbMosse.Maximum))
     End Sub
 
+    <Fact>
+    Public Sub StimaDelRisultato()
+        ' A 9x9 game, a stone a photo: a wall of Black on column C and of White on column D, 18 points to 45.
+        Dim c As String = Path.Combine(Path.GetTempPath(), "pke" & Now.Ticks), Pietre As New List(Of Integer()), f As New List(Of String)
+        f.Add(Salva(c, "IMG00.jpg"))
+        For i As Integer = 1 To 18
+            Pietre.Add({2 + (i + 1) Mod 2, (i - 1) \ 2, If(i Mod 2 = 1, 1, -1)})
+            f.Add(Salva(c, "IMG" & Format(i, "00") & ".jpg", Pietre.ToArray()))
+        Next
+        Avvia(W, f(0), f(18), "E" & Now.Ticks)
+        Assert.Contains("The estimated result of the game is: White wins by 33.5 points", Fine(W))
+        Assert.Equal(18, Mosse(W).Length)
+    End Sub
+
     ''' <summary>A click on the cell of row r, then t typed in it.</summary>
     Private Sub Modifica(r As Integer, t As String)
         W.Esegui(Sub()
@@ -211,5 +225,7 @@ Public Class ElaborazioneTest
         Assert.True(Fermata < 8)
         Assert.Equal(Fermata, W.Esegui(Function() W.Form.trbMosse.Maximum))
         Assert.Equal(7 + Fermata - 5, Mosse(W).Length)
+        ' Browsing at the pause did not change the numbers of the moves that followed.
+        Assert.All(Mosse(W).Select(Function(m, i) (m, i)), Sub(r) Assert.StartsWith(Format(r.i + 1, "000") & ".", r.m))
     End Sub
 End Class

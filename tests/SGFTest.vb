@@ -9,8 +9,7 @@ Public Class SGFTest
         ' Four handicap stones; White's fourth move captures the stone at D16.
         File.WriteAllText(f, "(;GM[1]FF[4]SZ[19]HA[4]PB[Bob]PW[Anna]KM[0.5]RE[W+R]DT[2024-03-01]AB[dd][pp][dp][pd]" &
                           ";W[cd];B[qj];W[de];B[jq];W[ed];B[jj];W[dc])")
-        Dim e As New DragEventArgs(New DataObject(DataFormats.FileDrop, New String() {f}), 0, 0, 0, DragDropEffects.All, DragDropEffects.None)
-        W.Chiama("lstMosse_DragDrop", W.Form.lstMosse, e)
+        Lascia(f)
 
         Assert.Equal({"B: D16", "B: Q4", "B: D4", "B: Q16", "001. W: C16", "002. B: R10", "003. W: D15", "004. B: K3",
                       "005. W: E16", "006. B: K10", "007. W: D17"}, ElaborazioneTest.Mosse(W))
@@ -23,17 +22,29 @@ Public Class SGFTest
 
         ' The rank chosen for Black (9p is the first of the list) reaches the SGF.
         W.Esegui(Sub() W.Form.cboRankNero.SelectedIndex = 0)
-        W.Avvia(Sub() W.Form.cmdCreate.PerformClick())
-        W.Attendi(Function() W.Form.cmdPosizioneNero.Visible)
-        W.Esegui(Sub() W.Form.cmdPosizioneNero.PerformClick())
-        W.Attendi(Function() W.Form.cmdOK.Visible And W.Form.cmdOK.Enabled)
-        W.Esegui(Sub() W.Form.cmdOK.PerformClick())
+        ' A short game: no result can be estimated.
+        Assert.Contains("The result of the game can not be estimated!", Crea())
         Dim Sgf As String = File.ReadAllText(Path.Combine(c, "Partita [007].sgf"))
         Assert.Contains("PB[Bob]BR[9p]", Sgf)
         Assert.Contains("AB[dd][pp][dp][pd]", Sgf)
         Assert.Contains(";W[cd];B[qj];W[de];B[jq];W[ed];B[jj];W[dc]", Sgf)
         Assert.True(File.Exists(Path.Combine(c, "Partita [007].png")))
     End Sub
+
+    ''' <summary>The file dropped on the list, as Explorer drops it.</summary>
+    Private Sub Lascia(f As String)
+        Dim e As New DragEventArgs(New DataObject(DataFormats.FileDrop, New String() {f}), 0, 0, 0, DragDropEffects.All, DragDropEffects.None)
+        W.Chiama("lstMosse_DragDrop", W.Form.lstMosse, e)
+    End Sub
+    ''' <summary>cmdCreate with Black's side confirmed; returns the results shown.</summary>
+    Private Function Crea() As String
+        W.Avvia(Sub() W.Form.cmdCreate.PerformClick())
+        W.Attendi(Function() W.Form.cmdPosizioneNero.Visible)
+        W.Esegui(Sub() W.Form.cmdPosizioneNero.PerformClick())
+        W.Attendi(Function() W.Form.cmdOK.Visible And W.Form.cmdOK.Enabled)
+        Crea = W.Esegui(Function() W.Form.cmdOK.Text)
+        W.Esegui(Sub() W.Form.cmdOK.PerformClick())
+    End Function
 
     <Fact>
     Public Sub StampaSchermoSalvaLaFoto()
