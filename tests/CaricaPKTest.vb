@@ -25,8 +25,12 @@ Public Class CaricaPKTest
         Dim Aperte As Integer = W.Esegui(Function() Application.OpenForms.Count)
         W.Avvia(Sub() W.Form.txtPrimoFile.Text = Sola)
         W.Attendi(Function() Application.OpenForms.Count > Aperte, 30)
+        Assert.Equal(9, CInt(W.Campo("NxN")))
         W.Esegui(Sub() Application.OpenForms(Application.OpenForms.Count - 1).Close())
-        W.Attendi(Function() CStr(W.Campo("Status")) = "Start" And W.Form.lblStatus.Text = "Data entry.")
+        ' The loader had read the board's size; the refusal resets it.
+        W.Attendi(Function() CInt(W.Campo("NxN")) = -1 And Application.OpenForms.Count = Aperte)
+        Assert.Equal("Start", CStr(W.Campo("Status")))
+        Assert.Equal("Data entry.", W.Esegui(Function() W.Form.lblStatus.Text))
 
         W.Esegui(Sub() W.Form.txtPrimoFile.Text = Analisi)
         Assert.Equal({"001. B: C7", "002. W: G3", "003. B: G7"}, ElaborazioneTest.Mosse(W))
