@@ -4,7 +4,6 @@ Public Class ElaborazioneTest
 
     ''' <summary>A run from the Start state: the grid is confirmed as it is found.</summary>
     Public Shared Sub Avvia(W As Finestra, Primo As String, Ultimo As String, Titolo As String, Optional Pausa As Integer = 0)
-        W.Azzera()
         W.Esegui(Sub()
                      W.Form.trbPausa.Value = Pausa
                      W.Form.chkPK.Checked = True : W.Form.chkSGF.Checked = True : W.Form.chkKifu.Checked = True

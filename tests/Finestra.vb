@@ -74,18 +74,15 @@ Public Class Finestra
         Return Esegui(Function() CType(Membro(nome), MethodInfo).Invoke(Form, argomenti))
     End Function
 
-    ''' <summary>Back to the start of a session, in English, with no game details.</summary>
-    Public Sub Azzera()
-        Chiama("ResetGlobale")
-        Esegui(Sub()
-                   Form.optEN.Checked = True
-                   Form.txtTitolo.Text = ""
-               End Sub)
-    End Sub
-
-    ''' <summary>The window goes without its close (which ends the program).</summary>
+    ''' <summary>
+    ''' The window goes without its close (which ends the program). Its timers live in components,
+    ''' which frmMain never disposes: they go first, or a tick would reach the disposed window.
+    ''' </summary>
     Public Sub Dispose() Implements IDisposable.Dispose
-        Esegui(Sub() Form.Dispose())
+        Esegui(Sub()
+                   CType(CType(Membro("components"), FieldInfo).GetValue(Form), IDisposable).Dispose()
+                   Form.Dispose()
+               End Sub)
     End Sub
 End Class
 

@@ -10,7 +10,6 @@ Public Class GestoriTest
 
     <Fact>
     Public Sub FileDigitatiOTrascinatiAbilitanoPlay()
-        W.Azzera()
         Dim c As String = Path.Combine(Path.GetTempPath(), "pkf" & Now.Ticks)
         Dim p1 As String = Salva(c, "A1.jpg"), p2 As String = Salva(c, "A2.jpg")
         W.Esegui(Sub()
@@ -34,14 +33,10 @@ Public Class GestoriTest
         W.Esegui(Sub() Application.OpenForms(Application.OpenForms.Count - 1).Close())
         W.Attendi(Function() Application.OpenForms.Count = Aperte, 30)
         Assert.Equal(p1, W.Esegui(Function() W.Form.txtPrimoFile.Text))
-        W.Esegui(Sub()
-                     W.Form.txtPrimoFile.Text = "" : W.Form.txtUltimoFile.Text = ""
-                 End Sub)
     End Sub
 
     <Fact>
     Public Sub DettagliDellaPartita()
-        W.Azzera()
         ' The details that name the files drop the characters a file name can't hold.
         W.Esegui(Sub()
                      W.Form.txtBianco.Text = "Ann/a:" : W.Form.txtNero.Text = "Bob"
@@ -68,10 +63,6 @@ Public Class GestoriTest
         Assert.Equal(ChrW(0), Premi("txtKifu_KeyPress", W.Form.txtLarghezza, "x"c))
         W.Esegui(Sub() W.Form.txtLarghezza.Text = "8.5")
         Assert.Equal(ChrW(0), Premi("txtKifu_KeyPress", W.Form.txtLarghezza, "."c))
-        W.Esegui(Sub()
-                     W.Form.txtBianco.Text = "" : W.Form.txtNero.Text = "" : W.Form.txtTeamBianco.Text = ""
-                     W.Form.txtData.Text = "" : W.Form.txtLarghezza.Text = "8"
-                 End Sub)
     End Sub
 
     <Fact>
@@ -94,12 +85,10 @@ Public Class GestoriTest
                  End Sub)
         Threading.Thread.Sleep(4000)
         Assert.Equal(1, CInt(W.Campo("Semaforo")))
-        W.Esegui(Sub() W.Form.cmdArresta.Enabled = False)
     End Sub
 
     <Fact>
     Public Sub CursoriESchede()
-        W.Azzera()
         W.Esegui(Sub() W.Form.trbPausa.Value = 3)
         Assert.Equal("Pause between pictures: 2 seconds.", W.Esegui(Function() W.Form.lblPausa.Text))
         W.Esegui(Sub() W.Form.trbPausa.Value = 2)
@@ -122,7 +111,6 @@ Public Class GestoriTest
                      W.Chiama("lstMosse_SelectionChanged", W.Form.lstMosse, EventArgs.Empty)
                  End Sub)
         Assert.False(W.Esegui(Function() W.Form.cmdTogli.Enabled))
-        W.Esegui(Sub() W.Form.lstMosse.Rows.Clear())
     End Sub
 
     <Fact>
@@ -156,10 +144,5 @@ Public Class GestoriTest
         W.Esegui(Sub() W.Chiama("picStones_MouseDown", W.Form.picStones, New MouseEventArgs(MouseButtons.Left, 1, W.Form.picStones.Width \ 2 + 5, W.Form.picStones.Height \ 2, 0)))
         Dim g2 = CType(W.Campo("Goban"), Point(,))
         Assert.Equal(Centro + New Size(1, 0), g2(0, 0))
-        W.Esegui(Sub() Cursor.Position = New Point(0, 0))
-        W.Esegui(Sub()
-                     W.Form.cmdConferma.Visible = False
-                     W.Form.cmdConferma.BackColor = SystemColors.Control
-                 End Sub)
     End Sub
 End Class

@@ -44,7 +44,6 @@ Public Class MembriTest
         Assert.Equal("&Manuale utente", W.Esegui(Function() a.cmdManuale.Text))
         W.Esegui(Sub() a.cmdOK.PerformClick())
         W.Attendi(Function() Application.OpenForms("frmAbout") Is Nothing, 30)
-        W.Esegui(Sub() W.Form.optEN.Checked = True)
     End Sub
 
     <Fact>
@@ -58,7 +57,6 @@ Public Class MembriTest
         Assert.Equal({"img1.jpg", "IMG2.jpg", "IMG10.jpg"}, Array.ConvertAll(l, Function(f) Path.GetFileName(f)))
 
         ' With analyses of the same photo in the folder, SavePK sorts them and saves the next one.
-        W.Azzera()
         Dim Titolo As String = "N" & Now.Ticks, Nomi As New List(Of String)
         For i As Integer = 1 To 3
             Dim n As Integer = i
@@ -71,8 +69,5 @@ Public Class MembriTest
         Next
         Assert.All(Nomi, Sub(n) Assert.True(File.Exists(n), n))
         Assert.Equal(3, New HashSet(Of String)(Nomi).Count)
-        W.Esegui(Sub()
-                     W.Form.txtTitolo.Text = "" : W.Form.txtBianco.Text = ""
-                 End Sub)
     End Sub
 End Class
