@@ -462,8 +462,9 @@ Partial Public Class frmMain
     End Sub
 
     Private Sub lstMosse_CellContentClick(sender As Object, e As System.Windows.Forms.DataGridViewCellEventArgs) Handles lstMosse.CellContentClick
-        If e.ColumnIndex <> 0 And e.RowIndex >= 0 Then
-            ' Every column except 0 becomes editable on click (Mono's grid reads the column's flag).
+        If e.ColumnIndex <> 0 And e.RowIndex >= 0 And e.RowIndex <> lstMosse.NewRowIndex Then
+            ' Every column except 0 becomes editable on click (Mono's grid reads the column's flag),
+            ' except in the grid's new row, which Mono's grid would commit as an empty row.
             lstMosse(e.ColumnIndex, e.RowIndex).ReadOnly = False : lstMosse.Columns(e.ColumnIndex).ReadOnly = False
             lstMosse.BeginEdit(True)
         End If

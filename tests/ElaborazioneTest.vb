@@ -103,16 +103,27 @@ Public Class ElaborazioneTest
         Assert.False(W.Esegui(Function() W.Form.cmdCreate.Enabled))
         Modifica(5, "W: D2")
         Assert.True(W.Esegui(Function() W.Form.cmdCreate.Enabled))
-        W.Esegui(Sub()
-                     W.Form.lstMosse.CurrentCell = W.Form.lstMosse(1, 6)
-                     W.Form.cmdAggiungi.PerformClick()
-                 End Sub)
+        ' A click on the last row (the grid's new row), then cmdTogli, which leaves it, or cmdAggiungi.
+        For Each b In {W.Form.cmdTogli, W.Form.cmdAggiungi}
+            W.Esegui(Sub()
+                         W.Form.lstMosse.Focus()
+                         W.Form.lstMosse.CurrentCell = W.Form.lstMosse(1, 6)
+                         W.Chiama("lstMosse_CellContentClick", W.Form.lstMosse, New DataGridViewCellEventArgs(1, 6))
+                         b.Focus() : b.PerformClick()
+                     End Sub)
+        Next
+        Assert.Equal({"006.W: D2", "007.B:"}, Mosse(W).Skip(5))
         Modifica(6, "B: F2")
+        ' The first move removed: the list is rebuilt, the colours follow the order.
+        W.Esegui(Sub()
+                     W.Form.lstMosse.CurrentCell = W.Form.lstMosse(1, 0)
+                     W.Form.cmdTogli.PerformClick()
+                 End Sub)
         ' cmdCreate names the files after the moves of the game.
         W.Avvia(Sub() W.Form.cmdCreate.PerformClick())
         Fine(W)
-        Sgf = File.ReadAllText(Path.Combine(c, Titolo & " [007].sgf"))
-        Assert.Contains(";B[cc];W[gg];B[gc];W[cg];B[ee];W[dh];B[fh])", Sgf)
+        Sgf = File.ReadAllText(Path.Combine(c, Titolo & " [006-01].sgf"))
+        Assert.Contains(";B[gg];W[gc];B[cg];W[ee];B[dh];W[fh])", Sgf)
     End Sub
 
     <Fact>
