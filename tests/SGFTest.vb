@@ -39,11 +39,7 @@ Public Class SGFTest
     ''' <summary>cmdCreate with Black's side confirmed; returns the results shown.</summary>
     Private Function Crea() As String
         W.Avvia(Sub() W.Form.cmdCreate.PerformClick())
-        W.Attendi(Function() W.Form.cmdPosizioneNero.Visible)
-        W.Esegui(Sub() W.Form.cmdPosizioneNero.PerformClick())
-        W.Attendi(Function() W.Form.cmdOK.Visible And W.Form.cmdOK.Enabled)
-        Crea = W.Esegui(Function() W.Form.cmdOK.Text)
-        W.Esegui(Sub() W.Form.cmdOK.PerformClick())
+        Return ElaborazioneTest.Fine(W)
     End Function
 
     <Fact>
