@@ -430,6 +430,8 @@ Partial Public Class frmMain
     Private Sub lstMosse_CellBeginEdit(sender As Object, e As System.Windows.Forms.DataGridViewCellCancelEventArgs) Handles lstMosse.CellBeginEdit
         ' The list is copied before editing so CellEndEdit can tell whether anything changed.
         ' Hover highlighting is off until the edit ends.
+        ' The grid's new row is not edited: Mono's grid would commit it as an empty row.
+        If e.RowIndex = lstMosse.NewRowIndex Then e.Cancel = True : Exit Sub
         Call CopiaLista() : Evidenzia = False : Call EvidenziaCella(e.RowIndex, True)
     End Sub
 
@@ -462,9 +464,8 @@ Partial Public Class frmMain
     End Sub
 
     Private Sub lstMosse_CellContentClick(sender As Object, e As System.Windows.Forms.DataGridViewCellEventArgs) Handles lstMosse.CellContentClick
-        If e.ColumnIndex <> 0 And e.RowIndex >= 0 And e.RowIndex <> lstMosse.NewRowIndex Then
-            ' Every column except 0 becomes editable on click (Mono's grid reads the column's flag),
-            ' except in the grid's new row, which Mono's grid would commit as an empty row.
+        If e.ColumnIndex <> 0 And e.RowIndex >= 0 Then
+            ' Every column except 0 becomes editable on click (Mono's grid reads the column's flag).
             lstMosse(e.ColumnIndex, e.RowIndex).ReadOnly = False : lstMosse.Columns(e.ColumnIndex).ReadOnly = False
             lstMosse.BeginEdit(True)
         End If

@@ -103,12 +103,11 @@ Public Class ElaborazioneTest
         Assert.False(W.Esegui(Function() W.Form.cmdCreate.Enabled))
         Modifica(5, "W: D2")
         Assert.True(W.Esegui(Function() W.Form.cmdCreate.Enabled))
-        ' A click on the last row (the grid's new row), then cmdTogli, which leaves it, or cmdAggiungi.
+        ' Two clicks on the last row (the grid's new row), then cmdTogli, which leaves it, or cmdAggiungi.
         For Each b In {W.Form.cmdTogli, W.Form.cmdAggiungi}
+            W.Esegui(Sub() W.Form.lstMosse.Focus())
+            Clic(1, 6) : Clic(1, 6)
             W.Esegui(Sub()
-                         W.Form.lstMosse.Focus()
-                         W.Form.lstMosse.CurrentCell = W.Form.lstMosse(1, 6)
-                         W.Chiama("lstMosse_CellContentClick", W.Form.lstMosse, New DataGridViewCellEventArgs(1, 6))
                          b.Focus() : b.PerformClick()
                      End Sub)
         Next
@@ -160,6 +159,16 @@ Public Class ElaborazioneTest
         Assert.Equal(18, Mosse(W).Length)
     End Sub
 
+    ''' <summary>A click on a cell of the move list as the grid receives it: its mouse down and up.</summary>
+    Private Sub Clic(c As Integer, r As Integer)
+        W.Esegui(Sub()
+                     Dim q As Rectangle = W.Form.lstMosse.GetCellDisplayRectangle(c, r, False)
+                     Dim m As New MouseEventArgs(MouseButtons.Left, 1, q.X + 4, q.Y + q.Height \ 2, 0)
+                     For Each n In {"OnMouseDown", "OnMouseUp"}
+                         GetType(DataGridView).GetMethod(n, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(W.Form.lstMosse, {m})
+                     Next
+                 End Sub)
+    End Sub
     ''' <summary>A click on the cell of row r, then t typed in it.</summary>
     Private Sub Modifica(r As Integer, t As String)
         W.Esegui(Sub()
