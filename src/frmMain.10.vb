@@ -30,14 +30,14 @@ Partial Public Class frmMain
 			If Sorgente.X > 0 Then
 				ASorg = Atan(Sorgente.Y / Sorgente.X)
 			ElseIf Sorgente.X < 0 Then
-				ASorg = Atan(Sorgente.Y / Sorgente.X) + PI * Sign(Sorgente.Y)
+				ASorg = Atan(Sorgente.Y / Sorgente.X) + PI * IIf(Sorgente.Y < 0, -1, 1)
 			Else
 				ASorg = Sign(Sorgente.Y) * PiQuarti(2)
 			End If
 			If Destin.X > 0 Then
 				ADest = Atan(Destin.Y / Destin.X)
 			ElseIf Destin.X < 0 Then
-				ADest = Atan(Destin.Y / Destin.X) + PI * Sign(Destin.Y)
+				ADest = Atan(Destin.Y / Destin.X) + PI * IIf(Destin.Y < 0, -1, 1)
 			Else
 				ADest = Sign(Destin.Y) * PiQuarti(2)
 			End If
@@ -375,8 +375,8 @@ Partial Public Class frmMain
 		' finite.
 		If LunghezzaX > LunghezzaY Then
 			Lunghezza = P1.X - P2.X
-			For i = Max(P1.X + Sign(Lunghezza) * SpLinea, 2) To _
-					Min(P2.X - Sign(Lunghezza) * SpLinea, FotoBN.Width - 3) Step -Sign(Lunghezza)
+			For i = Min(Max(P1.X + Sign(Lunghezza) * SpLinea, 2), FotoBN.Width - 3) To _
+					Max(Min(P2.X - Sign(Lunghezza) * SpLinea, FotoBN.Width - 3), 2) Step -Sign(Lunghezza)
 				' The row of the segment at column i. At i = P1.X this evaluates to P1.Y.
 				j = (i * P1.Y - P2.X * P1.Y - i * P2.Y + P1.X * P2.Y) / Lunghezza
 				For k = Max(j - SpLinea, 2) To Min(j + SpLinea, aa)
@@ -393,8 +393,8 @@ Partial Public Class frmMain
 			Next i
 		Else
 			Lunghezza = P1.Y - P2.Y
-			For k = Max(P1.Y + Sign(Lunghezza) * SpLinea, 2) To _
-					Min(P2.Y - Sign(Lunghezza) * SpLinea, aa) Step -Sign(Lunghezza)
+			For k = Min(Max(P1.Y + Sign(Lunghezza) * SpLinea, 2), aa) To _
+					Max(Min(P2.Y - Sign(Lunghezza) * SpLinea, aa), 2) Step -Sign(Lunghezza)
 				i = (P1.Y * P2.X - P1.X * P2.Y + P1.X * k - P2.X * k) / Lunghezza
 				For j = Max(i - SpLinea, 2) To Min(i + SpLinea, FotoBN.Width - 3)
 					If FotoBN.Data(k, j, 0) <> 0 Then

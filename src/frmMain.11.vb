@@ -50,10 +50,10 @@ Partial Public Class frmMain
 
                 If Not handicap Then
 
-                    ' Walks back to the nearest earlier frame with a nonzero Quante; the result
-                    ' does not depend on X or Y.
+                    ' Walks back to the nearest earlier frame with a nonzero Quante, stopping at
+                    ' frame 0; the result does not depend on X or Y.
                     J = Numero - 1
-                    Do Until Partita.Quante(J) <> 0 And J >= 0
+                    Do Until J <= 0 OrElse Partita.Quante(J) <> 0
                         J -= 1
                     Loop
 
@@ -353,9 +353,9 @@ Partial Public Class frmMain
         If Incrocio(3).X <> 99 Then
             If Incrocio(3).X = Incrocio(4).X And Incrocio(3).Y = Incrocio(4).Y Then
                 If POL > MediaL Then
-                    Incrocio(3).X = 99
-                Else
                     Incrocio(4).X = 99
+                Else
+                    Incrocio(3).X = 99
                 End If
             End If
         End If
@@ -472,7 +472,7 @@ Partial Public Class frmMain
         Dim Col As Integer
         Dim N As Integer
 
-        Dim StrM As Integer
+        Dim StrM As Integer, Prima As Integer
 
         StrM = Max(Numero, NumeroAttuale)
 
@@ -516,6 +516,9 @@ Partial Public Class frmMain
 
                     If txtPrimoFile.Text.ToLower.EndsWith(".sgf") = False Then
 
+                        ' The frame of the row before: its photo, or for a row with no photo the
+                        ' frame it was given.
+                        Prima = Numero
                         If lstMosse.Rows(I).Tag Is Nothing Then
                             Numero += 1
                         Else
@@ -523,16 +526,17 @@ Partial Public Class frmMain
                         End If
 
                         If I > 0 Then
+                            If lstMosse.Rows(I - 1).Tag IsNot Nothing Then Prima = lstMosse.Rows(I - 1).Tag
                             For X = 0 To NN1 : For Y = 0 To NN1
-                                    Partita.Stones(X, Y, Numero) = Partita.Stones(X, Y, lstMosse.Rows(I - 1).Tag)
+                                    Partita.Stones(X, Y, Numero) = Partita.Stones(X, Y, Prima)
                                 Next : Next
 
-                            ' Frames skipped between two tagged rows get the earlier board; with
+                            ' Frames skipped between two rows get the earlier board; with
                             ' tags 4 and 7, frames 5 and 6 copy frame 4.
-                            If CInt(lstMosse.Rows(I).Tag) - CInt(lstMosse.Rows(I - 1).Tag) > 1 Then
-                                For N = CInt(lstMosse.Rows(I - 1).Tag) + 1 To CInt(lstMosse.Rows(I).Tag) - 1
+                            If Numero - Prima > 1 Then
+                                For N = Prima + 1 To Numero - 1
                                     For X = 0 To NN1 : For Y = 0 To NN1
-                                            Partita.Stones(X, Y, N) = Partita.Stones(X, Y, lstMosse.Rows(I - 1).Tag)
+                                            Partita.Stones(X, Y, N) = Partita.Stones(X, Y, Prima)
                                         Next : Next
                                 Next
                             End If

@@ -55,10 +55,10 @@ Partial Public Class frmMain
                 ' maps "a" to 0.
                 m = AscW(Mid(HandicapSGF, (j - 1) * 4 + 2, 1)) - 97
                 n = AscW(Mid(HandicapSGF, (j - 1) * 4 + 3, 1)) - 97
-                ' Setup stones are stored as (n - NN1) * NxN - m, which is never positive while n
-                ' ≤ NN1, so the numbered-stone loop further down skips them. Any nonzero value
+                ' Setup stones are stored as (n - NN1) * NxN - m - 1, which is negative while n ≤
+                ' NN1, so the numbered-stone loop further down skips them. Any nonzero value
                 ' still sends a later move on that point to the repetition list.
-                TimeOut(m, n, 0) = (n - NN1) * NxN - m
+                TimeOut(m, n, 0) = (n - NN1) * NxN - m - 1
                 TimeOut(m, n, 1) = 0
             Next
         End If
@@ -66,7 +66,7 @@ Partial Public Class frmMain
             For j = 1 To Len(BiancheSGF) \ 4
                 m = AscW(Mid(BiancheSGF, (j - 1) * 4 + 2, 1)) - 97
                 n = AscW(Mid(BiancheSGF, (j - 1) * 4 + 3, 1)) - 97
-                TimeOut(m, n, 0) = (n - NN1) * NxN - m
+                TimeOut(m, n, 0) = (n - NN1) * NxN - m - 1
                 TimeOut(m, n, 1) = 1
             Next
         End If
@@ -290,6 +290,8 @@ Partial Public Class frmMain
         End If
         NomeFile = NomeFileNuovo(NomeFileDaDettagli() & " [" & Format(resto, "000"), ".png")
         Rip.Save(NomeFile)
+        ImgPB.Dispose() : Rip.Dispose()
+        Font2.Dispose() : Font3.Dispose() : BkgBrush.Dispose() : BkgBrush2.Dispose() : PenBlack.Dispose()
         On Error GoTo 0
         Cursor = Cursors.Default
 

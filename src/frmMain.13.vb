@@ -253,7 +253,8 @@ L1:
         PosizIniziale = " " & D("Error ", -1) & Err.Number & ":" & vbCrLf & Err.Description() & vbCrLf & vbCrLf & D("It is impossible to save the analysis of the game.", -1)
         If FileIn IsNot Nothing Then FileIn.Dispose()
         If FileOut IsNot Nothing Then FileOut.Dispose()
-        If File.Exists(NomeFile) Then
+        ' Only a file this call began to write is deleted: an analysis chosen for overwriting stays.
+        If FileOut IsNot Nothing AndAlso File.Exists(NomeFile) Then
             Kill(NomeFile)
         End If
         On Error GoTo 0
@@ -267,7 +268,7 @@ L1:
     ''' <returns>Il nome utilizzato per il salvataggio</returns>
     ''' <remarks></remarks>
     Private Function SaveSGF() As String
-        ' With Resume Next, a failing step is skipped and the name is still returned.
+        ' With Resume Next, a failing step is skipped; the name is returned only when none failed.
         On Error Resume Next
 
         Dim NomeFile As String, Testo As String, Scrivi As Boolean, OutFile As TextWriter, Stringa As String, Stringa2 As String
@@ -286,7 +287,7 @@ L1:
         chkSGF.Tag = NomeFile
         Scrivi = False
         ' si scrive l'intestazione del file
-        OutFile.WriteLine("(;FF[4]GM[1]SZ[" & Format(NxN) & "]CA[ISO-8859-1]AP[PhotoKifu:" & Versione & "]" & vbCrLf)
+        OutFile.WriteLine("(;FF[4]GM[1]SZ[" & Format(NxN) & "]CA[UTF-8]AP[PhotoKifu:" & Versione & "]" & vbCrLf)
         ' si scrivono le informazioni generali sulla partita
         If txtBianco.Text <> "" Then
             Stringa = "PW[" & txtBianco.Text & "]"
@@ -421,6 +422,8 @@ L1:
         OutFile.Flush()
         OutFile.Close()
 
+        ' A step that failed leaves the file missing or incomplete: no name is returned.
+        If Err.Number <> 0 Then NomeFile = ""
         On Error GoTo 0
         Return NomeFile
 
@@ -659,8 +662,8 @@ L1:
         ' Total number of pixels
         total = img.Width * img.Height
 
-        ' Weights and means are accumulated from level 1, so level 0 never enters p or m.
-        p(0) = 0
+        ' Weights and means are accumulated from level 0 (whose mean term is 0).
+        p(0) = histData(0) / total
         m(0) = 0
         For i = 0 To 255
             w(i) = histData(i) / total
@@ -680,6 +683,7 @@ L1:
                 Soglia = i
             End If
         Next i
+        im.Dispose()
 
         Return Soglia
 

@@ -16,11 +16,12 @@ Partial Public Class frmMain
         Dim i As Integer
 
         ' Finds the first "C[" not preceded by "P", so PC[ is left alone, and removes from the "C"
-        ' through the next "]". Only the first match is removed, and a "C[" at the very start of
-        ' the line is never examined. For example, "B[dd]C[ok]" becomes "B[dd]".
+        ' through the next "]", or to the end when no "]" follows. Only the first match is removed,
+        ' and a "C[" at the very start of the line is never examined. For example, "B[dd]C[ok]"
+        ' becomes "B[dd]".
         For i = 1 To Len(riga) - 3
             If UCase(Mid(riga, i, 3)) <> "PC[" And UCase(Mid(riga, i + 1, 2)) = "C[" Then
-                NuovaRiga = Strings.Left(riga, i) & Strings.Right(riga, Len(riga) - InStr(i + 1, riga, "]"))
+                NuovaRiga = Strings.Left(riga, i) & If(InStr(i + 1, riga, "]") > 0, Strings.Right(riga, Len(riga) - InStr(i + 1, riga, "]")), "")
                 Exit For
             End If
         Next
@@ -420,7 +421,7 @@ Partial Public Class frmMain
         ' An integer line must be shorter than head plus R_TerzaSeq4 characters.
         If TypeOf def Is Integer Then
             ' Legge un valore ad un intero
-            If Strings.Left(line, Len(head)) = head And Len(line) > Len(head) And Len(line) < (Len(head) + R_TerzaSeq4) Then
+            If Strings.Left(line, Len(head)) = head And Len(line) > Len(head) And Len(line) < (Len(head) + R_TerzaSeq4) AndAlso IsNumeric(Strings.Right(line, Len(line) - Len(head))) Then
                 ' La linea in formato corretto appartiene al record giusto
                 a = CInt(Strings.Right(line, Len(line) - Len(head)))
                 If min > Integer.MinValue And CInt(a) < min Then

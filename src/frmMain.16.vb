@@ -473,8 +473,8 @@ Partial Public Class frmMain
 
     Private Sub lstMosse_CellEndEdit(sender As Object, e As System.Windows.Forms.DataGridViewCellEventArgs) Handles lstMosse.CellEndEdit
         Dim Modificato As Boolean = False, i As Integer
-        ' Or evaluates both checks. The edit is refused only when both return False.
-        If Not (CheckSintassiLista(True) Or CheckSovrapposizioni()) Then
+        ' And evaluates both checks. The edit is refused when either returns False.
+        If Not (CheckSintassiLista(True) And CheckSovrapposizioni()) Then
             Beep() : Exit Sub
         Else
             Evidenzia = True : Call EvidenziaCella(lstMosse.CurrentCell.RowIndex, True)

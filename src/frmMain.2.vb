@@ -145,13 +145,13 @@ Partial Public Class frmMain
         ' Good matches are stored as a fallback template. A poor match is retried against the
         ' stored template and is replaced only if the new score is below Tolleranze.X.
         If Rmin < Tolleranze.Y Then
-            Ritaglio(Vertice) = FotoBNOld.Copy : RitaglioROI(Vertice) = FotoBNOld.ROI.Location
+            Ritaglio(Vertice) = FotoBNOld.Copy : RitaglioROI(Vertice) = FotoBNOld.ROI.Location - New Size(Goban(I, J))
         ElseIf Not IsNothing(Ritaglio(Vertice)) Then
             CvInvoke.MinMaxLoc(FotoBN.MatchTemplate(Ritaglio(Vertice), TemplateMatchingType.SqdiffNormed), Vmin, R, ML, MaxL)
             If Vmin < Tolleranze.X Then
                 Sovrascritto = True : Rmin = Vmin
-                AMRVertice.X = Goban(I, J).X + ML.X + FotoBN.ROI.X - RitaglioROI(Vertice).X
-                AMRVertice.Y = Goban(I, J).Y + ML.Y + FotoBN.ROI.Y - RitaglioROI(Vertice).Y
+                AMRVertice.X = ML.X + FotoBN.ROI.X - RitaglioROI(Vertice).X
+                AMRVertice.Y = ML.Y + FotoBN.ROI.Y - RitaglioROI(Vertice).Y
             End If
         End If
         If ShowDebug Then

@@ -468,7 +468,7 @@ Partial Public Class frmMain
         Dim Size As Integer
         Dim temp As Bitmap
 
-        temp = New Bitmap(FileAttuale.ToBitmap)
+        temp = FileAttuale.ToBitmap
         ' Half-side of each sample square. For NN1 = 18 it is 120\120 = 1 (3×3 pixels); for 12 it
         ' is 2 (5×5); for 8 it is 3 (7×7).
         Size = (NN1 * NN1 - 50 * NN1 + 696) \ 120

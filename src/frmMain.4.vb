@@ -22,12 +22,14 @@ Partial Public Class frmMain
         ' subtracting half the broad blur leaves it above zero, so the signed difference survives
         ' without clipping.
         difference = grigio + gaussian3 / 2 - gaussian5 / 2
+        gaussian3.Dispose() : gaussian5.Dispose() : grigio.Dispose()
         Application.DoEvents()
         CvInvoke.GaussianBlur(difference, difference, New Size(3, 3), 0)
         If (difference.Width > LatoMax) Or (difference.Height > LatoMax) Then difference = difference.Resize((Math.Min(LatoMax / difference.Width, LatoMax / difference.Height)), Inter.Area)
         ' After inversion, pixels at or below 125 become 255, so only points where the fine blur
         ' is darker than its surroundings end up white.
         CV_DifferenceOfGaussians = difference.Convert(Of Gray, Byte)().ThresholdBinary(New Gray(125), New Gray(255)).Not()
+        difference.Dispose()
     End Function
 
     Private Function Dec2Hex(ByVal r As Double) As String
@@ -198,6 +200,7 @@ Partial Public Class frmMain
             End If
             OutlinedPrint(gr, Font1, Testo, CalcolaCoordinateTesto(0, i, 1, 0, XT, Font1, Testo), True)
             OutlinedPrint(gr, Font1, Testo, CalcolaCoordinateTesto(NN1, i, -1, 0, XT, Font1, Testo), True)
+            Font1.Dispose()
             Select Case PN
                 Case "N"
                     Testo = Mid(Coord, NxN - i, 1)
@@ -214,12 +217,14 @@ Partial Public Class frmMain
                 Font1 = New Drawing.Font("Arial", 12 * FontRatio, FStyle, GraphicsUnit.Pixel)
             End If
             OutlinedPrint(gr, Font1, Testo, CalcolaCoordinateTesto(i, NN1, 0, -1, XT, Font1, Testo), True)
+            Font1.Dispose()
             If (chkRettifica.Checked = True And (Not txtPrimoFile.Text.ToLower.EndsWith(".sgf"))) Then
                 Font1 = New Drawing.Font("Arial", 10 * FontRatio, FStyle, GraphicsUnit.Pixel)
             Else
                 Font1 = New Drawing.Font("Arial", 8 * FontRatio, FStyle, GraphicsUnit.Pixel)
             End If
             OutlinedPrint(gr, Font1, Testo, CalcolaCoordinateTesto(i, 0, 0, 1, XT, Font1, Testo), True)
+            Font1.Dispose()
         Next i
     End Sub
 
@@ -256,7 +261,7 @@ Partial Public Class frmMain
                 Spessore = Math.Max(2 * DimLinea / 5, 2)
                 For i = 0 To NN1
                     For j = 0 To NN1
-                        Select Case Partita.Stones(i, j, Math.Max(Numero - 1, 0))
+                        Select Case Partita.Stones(i, j, N1)
                             Case -1 'Bianco
                                 Penna = New Pen(Color.White, Spessore)
                             Case 1 'Nero
@@ -269,7 +274,7 @@ Partial Public Class frmMain
                             Penna = New Pen(SystemColors.Highlight, 2 * Spessore)
                         End If
                         Penna.Alignment = Drawing2D.PenAlignment.Center
-                        If Partita.Stones(i, j, Math.Max(Numero - 1, 0)) = 0 Then   'Vuoto
+                        If Partita.Stones(i, j, N1) = 0 Then   'Vuoto
                             Quadrato = QDaFoto(Goban(i, j))
                             Decorazioni.DrawLine(Penna, Quadrato.X - DimLinea, Quadrato.Y, Quadrato.X + DimLinea + 1, Quadrato.Y)
                             Decorazioni.DrawLine(Penna, Quadrato.X, Quadrato.Y - DimLinea, Quadrato.X, Quadrato.Y + DimLinea + 1)
@@ -279,6 +284,7 @@ Partial Public Class frmMain
                             ' margin. Circles are 0.92 * 48 ≈ 44 pixels wide.
                             Decorazioni.DrawEllipse(Penna, Quadrato.X - Fattore * DP / 2, Quadrato.Y - Fattore * DP / 2, Fattore * DP, Fattore * DP)
                         End If
+                        Penna.Dispose()
                     Next j
                 Next i
             Else
@@ -311,6 +317,7 @@ Partial Public Class frmMain
                             ' of the stone axes.
                             Decorazioni.DrawEllipse(Penna, (Goban(i, j).X + SG(i, j).Width - CInt(Fattore * DimensionePietra(i, j, 4) / 2)), CInt(Goban(i, j).Y + SG(i, j).Height - Fattore * DimensionePietra(i, j, 5) / 2), CInt(Fattore * DimensionePietra(i, j, 4)), CInt((Fattore * DimensionePietra(i, j, 5))))
                         End If
+                        Penna.Dispose()
                     Next j
                 Next i
             End If
@@ -449,9 +456,9 @@ Partial Public Class frmMain
             If n > 0 Then
                 Testo = Format(n, "")
             Else
-                ' A negative n encodes a point as -n = column + row * NxN. With NxN = 19, n = -40
+                ' A negative n encodes a point as -n - 1 = column + row * NxN. With NxN = 19, n = -41
                 ' gives column 2 and row 2, printed as "C3".
-                Testo = Mid(Coord, CInt(1 + Val(-n Mod NxN)), 1) & Format(1 + -n \ NxN, "")
+                Testo = Mid(Coord, CInt(1 + Val((-n - 1) Mod NxN)), 1) & Format(1 + (-n - 1) \ NxN, "")
             End If
             If col = 0 Then
                 Penna2 = Brushes.White

@@ -82,6 +82,7 @@ Partial Public Class frmMain
         G.DrawClosedCurve(Penna, B)
         picFoto.Refresh()
         G.Dispose()
+        Penna.Dispose()
         Application.DoEvents()
     End Sub
 
@@ -217,6 +218,7 @@ Partial Public Class frmMain
         ' method.
         Dim Penna As New Pen(Color.Black, (DimensionePietra(NN1 \ 2, NN1 \ 2, 2) + DimensionePietra(NN1 \ 2, NN1 \ 2, 3)) / 45)
         Numero = 1
+        G.Dispose()
         G = Graphics.FromImage(picFoto.Image)
         G.FillRectangle(Brushes.White, 0, 0, 2 * X, 2 * Y)
         ' Pushes each corner out by 0.625 of a diagonal step. A corner at (400,140) with (1,1) at
@@ -253,6 +255,7 @@ Partial Public Class frmMain
                 End If
             Next
         Next
+        G.Dispose() : R.Dispose() : Penna.Dispose()
         picFoto.Image = B
 
         ' Errors from the save or the reload are ignored.
@@ -325,7 +328,9 @@ Partial Public Class frmMain
         ' The ROI limits Copy to the lens square. It must be cleared afterwards, or later uses of
         ' FileAttuale would see only that square.
         FileAttuale.ROI = New Rectangle(K.X - LatoLente, K.Y - LatoLente, 2 * LatoLente + 1, 2 * LatoLente + 1)
-        MG(0) = FileAttuale.Copy.Resize(5, Inter.Area)
+        Dim Lente As Image(Of Bgr, Byte) = FileAttuale.Copy
+        If MG(0) IsNot Nothing Then MG(0).Dispose()
+        MG(0) = Lente.Resize(5, Inter.Area) : Lente.Dispose()
         FileAttuale.ROI = Nothing
         Call CompletaRitaglio(MG(0), 5 * (2 * LatoLente + 1), E)
 

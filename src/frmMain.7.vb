@@ -102,6 +102,8 @@ Partial Public Class frmMain
 
         ' Line count minus one, -1 when none are found.
         RetteMax = UBound(RawLines.ToArray(), 1)
+        ' No line at all (a blank photo): no goban.
+        If RetteMax < 0 Then Exit Function
         For i = 0 To Min(127, RetteMax)
             If RawLines(i).Y < ThetaMin Then ThetaMin = RawLines(i).Y
             If RawLines(i).Y > ThetaMax Then ThetaMax = RawLines(i).Y
@@ -388,10 +390,10 @@ Partial Public Class frmMain
                         Next i
 
                         k = 0
-                        ' Two sums either side of the best. Out-of-range ones become +Infinity and
-                        ' never qualify.
+                        ' Two sums either side of the best. Out-of-range ones (past slot 16, the last
+                        ' this pencil filled) become +Infinity and never qualify.
                         For i = NormaMin(VSec).Indice - 2 To NormaMin(VSec).Indice + 2
-                            If i >= 0 And i <= UBound(Somme, 1) Then
+                            If i >= 0 And i <= 16 Then
                                 YVicini(k) = Somme(i)
                             Else
                                 YVicini(k) = Double.PositiveInfinity
@@ -635,7 +637,7 @@ Partial Public Class frmMain
 
         H2InserisciRettaHS2 = -1
         For i = 0 To UBound(Fascio)
-            If Abs(Retta.X - Fascio(i).X) < DeltaX Then
+            If Abs(Retta.X - Fascio(i).X) < DeltaX AndAlso (Fascio(i).X <> 0 OrElse Fascio(i).Y <> 0) Then
                 Exit Function
             End If
             If (Fascio(i).X = 0) AndAlso (Fascio(i).Y = 0) Then

@@ -357,6 +357,7 @@ Partial Public Class frmMain
             Next
         Next
         MG(1) = New Image(Of Bgr, Byte)(MGoban)
+        gMG.Dispose() : pMG.Dispose() : GobanFont.Dispose() : BW(0).Dispose() : MGoban.Dispose() : FotoTmp.Dispose()
 
     End Sub
 
@@ -381,9 +382,9 @@ Partial Public Class frmMain
                 RitDim = New Size(CInt(DimensionePietra(X0, Y0, 4) * 0.75) - 1, CInt(DimensionePietra(X0, Y0, 5) * 0.75) - 1)   ' 75% della Pietra
                 FotoBN.ROI = New Rectangle(Goban(X0, Y0) - RitDim, New Size(1 + 2 * RitDim.Width, 1 + 2 * RitDim.Height))
                 Ritaglio(I) = FotoBN.Copy
-                ' The top-left of the crop is kept so crop coordinates can be mapped back to the
-                ' photo.
-                RitaglioROI(I) = FotoBN.ROI.Location
+                ' The top-left of the crop is kept as an offset from its corner, so a match of the
+                ' crop in a later photo maps back to the corner.
+                RitaglioROI(I) = FotoBN.ROI.Location - New Size(Goban(X0, Y0))
             End If
         Next
         ' The ROI is reset so later work on FotoBN sees the whole image.
@@ -495,7 +496,7 @@ Partial Public Class frmMain
             End If
             ' Rows with no move number are setup stones: White ones go to BiancheSGF, Black ones
             ' to HandicapSGF.
-            If lstMosse(0, R).Value Is "" Then
+            If CStr(lstMosse(0, R).Value) = "" Then
                 If CL = "W" Then
                     ' La mossa è nella griglia delle pietre Bianche di partenza
                     BiancheSGF &= "[" & RotazioneSGF(MS) & "]"

@@ -267,7 +267,8 @@ OpenSGF_Error:
         i = 0
         ' Per-photo bookkeeping only applies when the session did not start from an SGF file.
         If txtPrimoFile.Text.ToLower.EndsWith(".sgf") = False Then
-            Do While Partita.Ins(Numero, i).X <> 0
+            ' The first Quante slots hold this photo's moves (a move on the first column has X = 0).
+            Do While i < Partita.Quante(Numero)
                 i += 1
                 ' At most 10 moves per photo; when full, nothing is recorded and Mosse is not
                 ' advanced.
@@ -420,6 +421,11 @@ OpenSGF_Error:
         h = c.GetHue
         s = c.GetSaturation
         b = c.GetBrightness
+        ' GetSaturation and GetBrightness are HSL values: they become the HSV ones the conversion
+        ' below takes.
+        v = b + s * Math.Min(b, 1 - b)
+        If v > 0 Then s = 2 * (1 - b / v) Else s = 0
+        b = v
 
         ' The minimums apply only in (0,1]; the default -1 leaves the value untouched.
         If MinS > 0 And MinS <= 1 Then

@@ -844,8 +844,8 @@ Public Module modScore
 
             ' A filled ko point goes to its colour only where intensity has the same sign.
             For I = 1 To kocalc
-                Dim koI As Integer = Math.Abs(KOPoint(I).X)
-                Dim koJ As Integer = Math.Abs(KOPoint(I).Y)
+                Dim koI As Integer = Math.Abs(KOPoint(I).X) - 1
+                Dim koJ As Integer = Math.Abs(KOPoint(I).Y) - 1
                 If Math.Sign(intensity(koI, koJ)) = Math.Sign(KOPoint(I).X) Then
                     finale(koI, koJ) = Math.Sign(KOPoint(I).X)
                     If finale(koI, koJ) = 1 Then whitepic += 1 Else blackpic += 1
@@ -854,8 +854,8 @@ Public Module modScore
             ' Seki stones go back on the board. A seki point that is empty on the clean board but
             ' has nonzero intensity adds one stone to its colour's count.
             For I = 1 To sekicalc
-                Dim pi As Integer = Math.Abs(seki(I).X)
-                Dim pj As Integer = Math.Abs(seki(I).Y)
+                Dim pi As Integer = Math.Abs(seki(I).X) - 1
+                Dim pj As Integer = Math.Abs(seki(I).Y) - 1
                 If finale(pi, pj) = 0 And intensity(pi, pj) <> 0 Then
                     'non previsti
                     If System.Math.Sign(Math.Sign(seki(I).X)) > 0 Then
@@ -941,6 +941,7 @@ Public Module modScore
                 ' the next pass.
                 Do
                     occhiPrima = Gruppi(indGruppo).eyes
+                    Gruppi(indGruppo).pietre = 0
                     For indElemento = 1 To Gruppi(indGruppo).size
                         idStringa = Gruppi(indGruppo).element(indElemento).id
                         If idStringa > 0 AndAlso stringhe(idStringa).size > 0 Then
@@ -1355,7 +1356,7 @@ Public Module modScore
                                     nuovocolore = ID(I, J)
                                     ' When both neighbours belong to different strings, the (I, J
                                     ' - 1) string's stones move into the current one and its size
-                                    ' becomes 0. Its index is not reused in this call.
+                                    ' becomes 0. Its index is free for a later new string.
                                     If vecchiacolore <> nuovocolore Then
                                         For indice_repeti = 1 To stringhe(vecchiacolore).size
                                             ID(stringhe(vecchiacolore).p(indice_repeti).X, stringhe(vecchiacolore).p(indice_repeti).Y) = nuovocolore
@@ -1374,7 +1375,11 @@ Public Module modScore
 
                     ' Nothing is 0 for an Integer, so this means the stone joined no string.
                     If ID(I, J) = Nothing Then
-                        K = K + 1
+                        ' The first free index: strings emptied by a merge are used again.
+                        K = 1
+                        Do While stringhe(K).size > 0
+                            K += 1
+                        Loop
                         stringhe(K).id = K
                         stringhe(K).colore = finale(I, J)
                         stringhe(K).size = 1
@@ -1559,10 +1564,10 @@ Public Module modScore
                                         CercaSeki += 1
                                         If stringhe(id_current).colore = 1 Then
                                             ' Same encoding as KOPoint: black stones are stored
-                                            ' positive and white stones negated.
-                                            seki(CercaSeki) = New Drawing.Point(TI, TJ)
+                                            ' positive and white stones negated, each point plus one.
+                                            seki(CercaSeki) = New Drawing.Point(TI + 1, TJ + 1)
                                         Else
-                                            seki(CercaSeki) = New Drawing.Point(-TI, -TJ)
+                                            seki(CercaSeki) = New Drawing.Point(-TI - 1, -TJ - 1)
                                         End If
                                     Next
                                 Next
@@ -1576,9 +1581,9 @@ Public Module modScore
                                         If stringhe(id_current).colore = 1 Then br1 = Brushes.Black Else br1 = Brushes.White
                                         CercaSeki += 1
                                         If stringhe(id_current).colore = 1 Then
-                                            seki(CercaSeki) = New Drawing.Point(TI, TJ)
+                                            seki(CercaSeki) = New Drawing.Point(TI + 1, TJ + 1)
                                         Else
-                                            seki(CercaSeki) = New Drawing.Point(-TI, -TJ)
+                                            seki(CercaSeki) = New Drawing.Point(-TI - 1, -TJ - 1)
                                         End If
                                     Next
                                 Next
@@ -1588,6 +1593,7 @@ Public Module modScore
                 Next
             End If
         Next
+        BK.Dispose()
     End Function
 
     Private Sub CercaSnapBack()
@@ -2085,6 +2091,8 @@ Public Module modScore
 
                 finale(Punto.X, Punto.Y) = 0
             Next
+            ' st's own liberties again, in place of the last trial extension's.
+            stringhe(st).liberta = danger
             If sum > 4 Then sotto = False
         End If
 
@@ -2505,11 +2513,11 @@ Public Module modScore
                     If a <> 0 Then
                         finale(i, j) = a
                         RiempieKO = RiempieKO + 1
-                        ' The point is stored multiplied by the filling colour, so Abs gives the
-                        ' point and Sign the colour. Example: white at (4, 7) is stored as (-4,
-                        ' -7).
-                        KOPoint(RiempieKO).X = i * a
-                        KOPoint(RiempieKO).Y = j * a
+                        ' The point plus one is stored multiplied by the filling colour, so Abs - 1
+                        ' gives the point and Sign the colour, also on the first line. Example: white
+                        ' at (4, 7) is stored as (-5, -8).
+                        KOPoint(RiempieKO).X = (i + 1) * a
+                        KOPoint(RiempieKO).Y = (j + 1) * a
                         If b Then
                             NS = CalcolaStringhe()
                             C = ID(i, j)
@@ -2517,8 +2525,8 @@ Public Module modScore
                                 z = CType(stringhe(C).liberta(0), Drawing.Point)
                                 finale(z.X, z.Y) = a
                                 RiempieKO = RiempieKO + 1
-                                KOPoint(RiempieKO).X = z.X * a
-                                KOPoint(RiempieKO).Y = z.Y * a
+                                KOPoint(RiempieKO).X = (z.X + 1) * a
+                                KOPoint(RiempieKO).Y = (z.Y + 1) * a
                                 NS = CalcolaStringhe()
                                 If Not InAtari(z.X, z.Y, a) Then
                                     finale(i, j) = -a

@@ -11,7 +11,7 @@ Public Class CaricaPKTest
         Using Prima As New Finestra()
             ' Paths as Windows writes them (MONO_IOMAP): the outputs go beside the photos.
             ElaborazioneTest.Avvia(Prima, c & "\IMG1.jpg", c & "\IMG10.jpg", Titolo)
-            Assert.Equal("Two moves found: C3 and E5", ElaborazioneTest.Anomalia(Prima))
+            Assert.Equal("Two moves found: A3 and E5", ElaborazioneTest.Anomalia(Prima))
             Griglia = CType(Prima.Campo("Goban"), Point(,)).Clone()
             Prima.Campo("Semaforo") = -1
             ElaborazioneTest.Fine(Prima)
@@ -43,12 +43,12 @@ Public Class CaricaPKTest
 
         ' Play asks again about the photo of the anomaly, then runs to the end.
         W.Avvia(Sub() W.Form.cmdElabora.PerformClick())
-        Assert.Equal("Two moves found: C3 and E5", ElaborazioneTest.Anomalia(W))
+        Assert.Equal("Two moves found: A3 and E5", ElaborazioneTest.Anomalia(W))
         ElaborazioneTest.Rispondi(W, Function() W.Form.cmdDueMosse)
         ElaborazioneTest.Fine(W)
-        Assert.Equal({"001. B: C7", "002. W: G3", "003. B: G7", "004. W: C3", "005. B: E5", "006. W: E3"}, ElaborazioneTest.Mosse(W))
+        Assert.Equal({"001. B: C7", "002. W: G3", "003. B: G7", "004. W: A3", "005. B: E5", "006. W: E3"}, ElaborazioneTest.Mosse(W))
         Dim Sgf As String = File.ReadAllText(Directory.GetFiles(c, Titolo & " [006]*.sgf").Single())
         Assert.Contains("GN[" & Titolo & "]", Sgf)
-        Assert.Contains(";B[cc];W[gg];B[gc];W[cg];B[ee];W[eg]", Sgf)
+        Assert.Contains(";B[cc];W[gg];B[gc];W[ag];B[ee];W[eg]", Sgf)
     End Sub
 End Class

@@ -46,14 +46,14 @@ Public Class ElaborazioneTest
                         End Function)
     End Function
 
-    ''' <summary>The photos of the game of the first run: one stone more a photo, two in the fifth.</summary>
+    ''' <summary>The photos of the game of the first run: one stone more a photo, two in the fifth (one on the first column).</summary>
     Public Shared Function Sequenza(c As String) As String()
         Return {Salva(c, "IMG1.jpg"),
             Salva(c, "IMG2.jpg", {2, 2, 1}),
             Salva(c, "IMG3.jpg", {2, 2, 1}, {6, 6, -1}),
             Salva(c, "IMG4.jpg", {2, 2, 1}, {6, 6, -1}, {6, 2, 1}),
-            Salva(c, "IMG5.jpg", {2, 2, 1}, {6, 6, -1}, {6, 2, 1}, {2, 6, -1}, {4, 4, 1}),
-            Salva(c, "IMG10.jpg", {2, 2, 1}, {6, 6, -1}, {6, 2, 1}, {2, 6, -1}, {4, 4, 1}, {4, 6, -1})}
+            Salva(c, "IMG5.jpg", {2, 2, 1}, {6, 6, -1}, {6, 2, 1}, {0, 6, -1}, {4, 4, 1}),
+            Salva(c, "IMG10.jpg", {2, 2, 1}, {6, 6, -1}, {6, 2, 1}, {0, 6, -1}, {4, 4, 1}, {4, 6, -1})}
     End Function
 
     <Fact>
@@ -61,7 +61,7 @@ Public Class ElaborazioneTest
         Dim c As String = Path.Combine(Path.GetTempPath(), "pka" & Now.Ticks), Titolo As String = "A" & Now.Ticks
         Dim f() As String = Sequenza(c)
         Avvia(W, f(0), f(5), Titolo)
-        Assert.Equal("Two moves found: C3 and E5", Anomalia(W))
+        Assert.Equal("Two moves found: A3 and E5", Anomalia(W))
         Assert.Equal({"001. B: C7", "002. W: G3", "003. B: G7"}, Mosse(W))
         Assert.True(W.Esegui(Function() W.Form.cmdDueMosse.Visible And W.Form.cmdPrimaMossa.Visible And W.Form.cmdScarta.Visible))
         Assert.False(W.Esegui(Function() W.Form.cmdMossa1PassoMossa2.Visible Or W.Form.cmdPrimaSequenza.Visible Or W.Form.cmdPasso.Visible))
@@ -81,13 +81,15 @@ Public Class ElaborazioneTest
             Assert.Equal(Verso.Item2, CStr(W.Campo("PosN")))
         Next
         Dim Risultati As String = Fine(W)
-        Assert.Equal({"001. B: C7", "002. W: G3", "003. B: G7", "004. W: C3", "005. B: E5", "006. W: E3"}, Mosse(W))
+        Assert.Equal({"001. B: C7", "002. W: G3", "003. B: G7", "004. W: A3", "005. B: E5", "006. W: E3"}, Mosse(W))
         Dim Scritti() As String = Directory.GetFiles(c, Titolo & "*")
+        ' Both moves of the fifth photo are in the analysis, the one on the first column too.
+        Assert.Contains(Scritti, Function(n) n.EndsWith(".pk") AndAlso File.ReadAllText(n).Contains("(0;6)"))
         Assert.Contains(Scritti, Function(n) n.EndsWith(".sgf"))
         Assert.Contains(Scritti, Function(n) n.EndsWith(".png"))
         Assert.Equal(2, Scritti.Count(Function(n) n.EndsWith(".pk")))
         Dim Sgf As String = File.ReadAllText(Scritti.First(Function(n) n.EndsWith(".sgf")))
-        Assert.Contains(";B[cc];W[gg];B[gc];W[cg];B[ee];W[eg]", Sgf)
+        Assert.Contains(";B[cc];W[gg];B[gc];W[ag];B[ee];W[eg]", Sgf)
         Assert.Contains("5 pictures has been examined making a total of 6 moves.", Risultati)
         ' The photo slider goes to a photo with its position and its move's row.
         W.Esegui(Sub()
@@ -122,7 +124,7 @@ Public Class ElaborazioneTest
         W.Avvia(Sub() W.Form.cmdCreate.PerformClick())
         Fine(W)
         Sgf = File.ReadAllText(Path.Combine(c, Titolo & " [006-01].sgf"))
-        Assert.Contains(";B[gg];W[gc];B[cg];W[ee];B[dh];W[fh])", Sgf)
+        Assert.Contains(";B[gg];W[gc];B[ag];W[ee];B[dh];W[fh])", Sgf)
     End Sub
 
     <Fact>

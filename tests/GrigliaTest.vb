@@ -30,6 +30,11 @@ Public Class GrigliaTest
         Dim a() As Point = Angoli(), d As Integer = (Lato - 1) * Passo
         Vicino(New Point(Margine, Margine - 30), a(0)) : Vicino(New Point(Margine + d, Margine - 30), a(1))
         Vicino(New Point(Margine + d, Margine - 30 + d), a(2)) : Vicino(New Point(Margine, Margine - 30 + d), a(3))
+        ' The board's colour, bright and saturated enough, is the colour of the photo's board.
+        W.Chiama("ColoreMedioGoban")
+        Dim Tavola As Color = W.Esegui(Function() CType(W.Campo("FileAttuale"), Object).ToBitmap().GetPixel(Margine + 9 * Passo \ 2, Margine - 30 + 9 * Passo \ 2))
+        Dim Stima As Color = CType(W.Campo("GobanRGB"), Color)
+        Assert.True(Math.Abs(CInt(Stima.R) - Tavola.R) + Math.Abs(CInt(Stima.G) - Tavola.G) + Math.Abs(CInt(Stima.B) - Tavola.B) < 12, $"{Stima} is not {Tavola}")
 
         ' The perspective pair maps the corners onto the rectified grid and back.
         W.Chiama("CalcolaRettificazione", True)
@@ -46,6 +51,38 @@ Public Class GrigliaTest
         Dim b() As Point = Angoli()
         For i As Integer = 0 To 3
             Vicino(a(i) + New Size(6, 4), b(i), 1)
+        Next
+        ' A stone on a corner, then gone: that corner is found again through the template kept
+        ' from a good match, where the camera is now.
+        Spostamento = New Point(12, 8)
+        Dim f3 As String = Salva(c, "G3.jpg", {2, 2, 1}, {0, 0, 1}), f4 As String = Salva(c, "G4.jpg", {2, 2, 1})
+        Spostamento = Point.Empty
+        W.Chiama("LoadFoto", f3, True) : W.Chiama("LoadFoto", f4, True)
+        b = Angoli()
+        For i As Integer = 0 To 3
+            Vicino(a(i) + New Size(12, 8), b(i), 1)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub FotoVuotaEGobanAlBordo()
+        Dim c As String = Path.Combine(Path.GetTempPath(), "pkb" & Now.Ticks)
+        W.Campo("NxN") = -1 : W.Campo("NN1") = -1
+        ' A photo with no board: no lines, no goban.
+        W.Chiama("LoadFoto", Nascosto(c, "V.jpg"), True)
+        Assert.False(CBool(W.Chiama("H2CercaGoban", True)))
+        ' The board's right edge a few pixels from the photo's: it is found and followed.
+        Spostamento = New Point(144, 0)
+        Dim f1 As String = Salva(c, "B1.jpg"), f2 As String = Salva(c, "B2.jpg")
+        Spostamento = Point.Empty
+        W.Chiama("LoadFoto", f1, True)
+        Assert.True(CBool(W.Chiama("H2CercaGoban", True)))
+        Dim a() As Point = Angoli()
+        W.Chiama("InizializzaRitagli") : W.Chiama("CalcolaGriglia", True)
+        W.Chiama("LoadFoto", f2, True)
+        Dim b() As Point = Angoli()
+        For i As Integer = 0 To 3
+            Vicino(a(i), b(i), 1)
         Next
     End Sub
 End Class

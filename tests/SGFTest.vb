@@ -6,14 +6,16 @@ Public Class SGFTest
     Public Sub MostraEScriveUnSGF()
         Dim c As String = Path.Combine(Path.GetTempPath(), "pks" & Now.Ticks), f As String = Path.Combine(c, "Partita.sgf")
         Directory.CreateDirectory(c)
-        ' Four handicap stones; White's fourth move captures the stone at D16.
-        File.WriteAllText(f, "(;GM[1]FF[4]SZ[19]HA[4]PB[Bob]PW[Anna]KM[0.5]RE[W+R]DT[2024-03-01]AB[dd][pp][dp][pd]" &
-                          ";W[cd];B[qj];W[de];B[jq];W[ed];B[jj];W[dc])")
+        ' Four handicap stones; White's fourth move captures the stone at D16. The file ends in a
+        ' comment cut short.
+        File.WriteAllText(f, "(;GM[1]FF[4]SZ[19]HA[4]PB[Bòb]PW[Anna]KM[0.5]RE[W+R]DT[2024-03-01]AB[dd][pp][dp][pd]" &
+                          ";W[cd];B[qj];W[de];B[jq];W[ed];B[jj];W[dc]C[Anna wins")
+        Assert.Equal(";W[dc]", CStr(W.Chiama("StripC", ";W[dc]C[Anna wins")))
         Lascia(f)
 
         Assert.Equal({"B: D16", "B: Q4", "B: D4", "B: Q16", "001. W: C16", "002. B: R10", "003. W: D15", "004. B: K3",
                       "005. W: E16", "006. B: K10", "007. W: D17"}, ElaborazioneTest.Mosse(W))
-        Assert.Equal("Bob", W.Esegui(Function() W.Form.txtNero.Text))
+        Assert.Equal("Bòb", W.Esegui(Function() W.Form.txtNero.Text))
         Assert.Equal("Anna", W.Esegui(Function() W.Form.txtBianco.Text))
         Assert.Equal("2024-03-01", W.Esegui(Function() W.Form.txtData.Text))
         Assert.NotNull(W.Esegui(Function() W.Form.picFoto.Image))
@@ -25,7 +27,8 @@ Public Class SGFTest
         ' A short game: no result can be estimated.
         Assert.Contains("The result of the game can not be estimated!", Crea())
         Dim Sgf As String = File.ReadAllText(Path.Combine(c, "Partita [007].sgf"))
-        Assert.Contains("PB[Bob]BR[9p]", Sgf)
+        Assert.Contains("CA[UTF-8]", Sgf)
+        Assert.Contains("PB[Bòb]BR[9p]", Sgf)
         Assert.Contains("AB[dd][pp][dp][pd]", Sgf)
         Assert.Contains(";W[cd];B[qj];W[de];B[jq];W[ed];B[jj];W[dc]", Sgf)
         Assert.True(File.Exists(Path.Combine(c, "Partita [007].png")))
