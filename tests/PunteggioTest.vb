@@ -1,8 +1,9 @@
-''' <summary>The estimate of the result (modScore) of a position and of its mirror image.</summary>
+''' <summary>The estimate of the result (modScore) of a position and of its mirror image, on the window's thread as the program makes it.</summary>
 Public Class PunteggioTest
+    Inherits ConFinestra
 
     ''' <summary>The score of a 19x19 position given as 19 rows of "B", "W" and ".", mirrored left to right on request.</summary>
-    Private Shared Function Punteggio(Righe() As String, Specchio As Boolean) As Double
+    Private Function Punteggio(Righe() As String, Specchio As Boolean) As Double
         Dim Nere As Integer = 0, Bianche As Integer = 0
         For y As Integer = 0 To 18
             For x As Integer = 0 To 18
@@ -12,13 +13,14 @@ Public Class PunteggioTest
                 If c = "W"c Then Bianche += 1
             Next
         Next
-        Return modScore.CalcolaScore(18, "Japanese", 6.5, 0, Bianche, Nere)
+        Return W.Esegui(Function() modScore.CalcolaScore(18, D("Japanese", -1), 6.5, 0, Bianche, Nere))
     End Function
 
     <Fact>
     Public Sub KoSulPrimoLato()
-        ' Bands of territory between walls; at A9 a black stone in atari makes A8 a ko point
-        ' that Black fills. On the first column or on the last, the estimate is the same.
+        ' Bands of territory between walls; at A9 a black stone in atari makes A8 a ko point,
+        ' which Black fills (a point less of territory). On the first column or on the last, the
+        ' estimate is the same.
         Dim Posizione() As String = {
             "...................",
             "...................",
@@ -39,7 +41,7 @@ Public Class PunteggioTest
             "...................",
             "...................",
             "..................."}
-        Assert.Equal(-62.5, Punteggio(Posizione, False))
-        Assert.Equal(-62.5, Punteggio(Posizione, True))
+        Assert.Equal(-63.5, Punteggio(Posizione, False))
+        Assert.Equal(-63.5, Punteggio(Posizione, True))
     End Sub
 End Class
