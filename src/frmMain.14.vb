@@ -13,7 +13,7 @@ Partial Public Class frmMain
         '
 
         Dim NuovaRiga As String = riga
-        Dim i As Integer
+        Dim i As Integer, Chiusa As Integer
 
         ' Finds the first "C[" not preceded by "P", so PC[ is left alone, and removes from the "C"
         ' through the next "]", or to the end when no "]" follows. Only the first match is removed,
@@ -21,7 +21,8 @@ Partial Public Class frmMain
         ' becomes "B[dd]".
         For i = 1 To Len(riga) - 3
             If UCase(Mid(riga, i, 3)) <> "PC[" And UCase(Mid(riga, i + 1, 2)) = "C[" Then
-                NuovaRiga = Strings.Left(riga, i) & If(InStr(i + 1, riga, "]") > 0, Strings.Right(riga, Len(riga) - InStr(i + 1, riga, "]")), "")
+                Chiusa = InStr(i + 1, riga, "]")
+                NuovaRiga = Strings.Left(riga, i) & If(Chiusa > 0, Strings.Right(riga, Len(riga) - Chiusa), "")
                 Exit For
             End If
         Next

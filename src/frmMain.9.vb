@@ -423,9 +423,9 @@ OpenSGF_Error:
         b = c.GetBrightness
         ' GetSaturation and GetBrightness are HSL values: they become the HSV ones the conversion
         ' below takes.
-        v = b + s * Math.Min(b, 1 - b)
-        If v > 0 Then s = 2 * (1 - b / v) Else s = 0
-        b = v
+        Dim Valore As Double = b + s * Math.Min(b, 1 - b)
+        If Valore > 0 Then s = 2 * (1 - b / Valore) Else s = 0
+        b = Valore
 
         ' The minimums apply only in (0,1]; the default -1 leaves the value untouched.
         If MinS > 0 And MinS <= 1 Then
