@@ -1,7 +1,0 @@
-Partial Public Class frmMain
-    Inherits System.Windows.Forms.Form
-
-#Region "Variabili"
-#End Region 'Variabili
-
-End Class
