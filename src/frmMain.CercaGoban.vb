@@ -15,16 +15,9 @@ Imports System.Numerics
 Imports System.Diagnostics
 Imports System.Security.Cryptography
 
-#Region " Strutture Dati "
 Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
 
-#Region "***** Digitalizzatore: Variabili Globali *****"
-    ' *************************************************
-#End Region
-
-#Region "***** Digitalizzatore: Strato Omografico 2 *****"
-    ' *****************************************************
 #Region "---------- <Ricerca del Goban> ----------"
     Private Function H2CercaGoban(ByVal CalcolaNN1 As Boolean) As Boolean
         ' ===================================================================
@@ -761,7 +754,5 @@ Partial Public Class frmMain
     End Function
 
 #End Region
-#End Region
 
 End Class
-#End Region

@@ -8,11 +8,6 @@ Imports System.Drawing.Text
 Partial Public Class frmMain
     Inherits Form
 
-    'Dichiarazioni modulo
-
-
-#Region "File SGF"
-
     ''' <summary>
     ''' Outlines one side of the board, picked by PosN ("N", "S", "E" or "W"), with a dark red
     ''' closed curve that runs from just outside that edge in to the board centre. The NN1 \ 2 - 2
@@ -273,10 +268,6 @@ Partial Public Class frmMain
         End If
     End Sub
 
-#End Region
-
-#Region "Errori bordi"
-
     ''' <summary>
     ''' Shows the area around the pointer magnified 5× in picStones, with a red mark at the nearest
     ''' board corner, to support corner calibration.
@@ -391,7 +382,5 @@ Partial Public Class frmMain
         If lblToolTip.Text <> T Then lblToolTip.Text = T
         lblToolTip.Tag = "Show"
     End Sub
-
-#End Region
 
 End Class

@@ -12,9 +12,6 @@ Imports Emgu.Util
 Partial Public Class frmMain
 	Inherits System.Windows.Forms.Form
 
-#Region "Dichiarazioni Globali"
-#End Region
-
 	''' <summary>
 	''' Returns the direction of S1 to S2 minus the direction of E1 to E2, in radians. The result is
 	''' not wrapped, so it can approach plus or minus 2*PI.

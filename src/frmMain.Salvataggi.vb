@@ -7,14 +7,8 @@ Imports Emgu.CV.Structure
 Partial Public Class frmMain
     Inherits Form
 
-#Region "Variabili varie"
-
-#End Region
-
-#Region "Procedure e funzioni"
-
     ''' <summary>
-    ''' Salva sotto forma di file di testo l'analisi della partita srganizzata in una struttura dati
+    ''' Salva sotto forma di file di testo l'analisi della partita organizzata in una struttura dati
     ''' </summary>
     ''' <returns>Il nome utilizzato per il salvataggio o il messaggio di errore</returns>
     ''' <remarks></remarks>
@@ -263,7 +257,7 @@ L1:
     End Function
 
     ''' <summary>
-    ''' Salva sotto forma di file SGF l'analisi della partita srganizzata in una struttura dati
+    ''' Salva sotto forma di file SGF l'analisi della partita organizzata in una struttura dati
     ''' </summary>
     ''' <returns>Il nome utilizzato per il salvataggio</returns>
     ''' <remarks></remarks>
@@ -698,7 +692,5 @@ L1:
         Return Testo
 
     End Function
-
-#End Region
 
 End Class

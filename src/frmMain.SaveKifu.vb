@@ -5,16 +5,6 @@ Imports Emgu.CV.CvEnum
 Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
 
-#Region "Constants"
-
-#End Region
-
-#Region "Variables"
-
-#End Region
-
-#Region "Functions"
-
     Private Function SaveKifu() As String
         Dim j, m, n, N1, N2, i, resto, MoveZero, Larghezza As Integer
         Dim H, T1, T2, W2, BorderSize As Integer
@@ -297,11 +287,5 @@ Partial Public Class frmMain
 
         Return NomeFile
     End Function
-
-#End Region
-
-#Region "Windows Form Designer generated code"
-
-#End Region
 
 End Class

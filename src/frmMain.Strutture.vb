@@ -2,10 +2,6 @@ Imports System.Threading
 Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
 
-#Region "Controlli"
-
-
-#End Region
     ''' <summary>
     ''' This is a value type, so assignment copies all six fields. A Point7D that is never assigned
     ''' has C at the origin and every Double at zero.

@@ -137,7 +137,7 @@ Partial Public Class frmMain
     Private Incrocio(4) As Point
     Private LatoOrtogonale As Double = 1
     Private LGColore As Integer               'Numero di pezzi dello stesso colore
-    Private LGTotL As Integer 'ok             'Numero di righe o colonne
+    Private LGTotL As Integer                 'Numero di righe o colonne
     Private Manuale As Boolean
     Private Matrice As Mat
     Private MatriceInversa As Mat
@@ -153,20 +153,17 @@ Partial Public Class frmMain
     Private MossePrima As Integer             'Numero massimo di mosse rimaste indietro
     Private MosseSGF As String
     Private NMosse As Integer
-    Private NN1 As Integer 'ok               'NxN - 1
+    Private NN1 As Integer                    'NxN - 1
     ''' <summary>
     ''' A bound of 4 gives 5 points, indexed 0 to 4.
     ''' </summary>
     Private NodoGeometrico(4) As PointF       'Punto di intersezione geometrica delle rette
     Private NumeroAttuale As Integer          'Foto attualmente elaborata
-    Private Numero As Integer 'ok             'Numero quadrati dello scacchiere
-    Private Numero1 As Integer               'Soglia Canny finale
-    Private Numero2 As Integer               'Soglia avanzamento pixel tra 0 e 349
-    Private NumeroOK As Integer     'ok       'Numero incroci individuati dalla FHT
-    ''' <summary>
-    ''' For a 19 x 19 board this is 361, and NN1 is then 360.
-    ''' </summary>
-    Private NxN As Integer    'ok            '(19x19=361)
+    Private Numero As Integer                 'Foto mostrata o elaborata (indice in Files)
+    Private Numero1 As Integer                'Indice della prima foto in Files
+    Private Numero2 As Integer                'Indice dell'ultima foto in Files
+    Private NumeroOK As Integer               'Prima foto dopo quella della calibrazione
+    Private NxN As Integer                    'Linee del goban (19 sul 19x19)
     Private PdV7D As Point7D
     Private Partita As Struttura
     Private Pfoto As PointF
@@ -202,9 +199,9 @@ Partial Public Class frmMain
     ''' This holds 20 rows of 4 counters, with indexes 0 to 19 and 0 to 3.
     ''' </summary>
     Private SpaziHT(19, 3) As Integer         'Contatori per le ampiezze dello spazio di Hough
-    Private Status As String = "Start"        'Tempo trascorso dalla partenza
+    Private Status As String = "Start"        'Start, Run, Pause, Kifu, End o Error
     Private TabSelezionabili As Boolean = False
-    Private ToolTipP As PointF 'ok            'Indica il punto dello schermo attuale per il tooltip
+    Private ToolTipP As PointF                'Indica il punto dello schermo attuale per il tooltip
     ''' <summary>
     ''' This starts at (-1, -1), outside every 0-based board index.
     ''' </summary>
