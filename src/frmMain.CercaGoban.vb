@@ -4,16 +4,7 @@ Option Infer Off
 
 Imports Emgu.CV
 Imports Emgu.CV.Structure
-Imports Emgu.CV.CvEnum
-Imports Emgu.CV.UI
-Imports Emgu.CV.Util
-
-Imports System
-Imports System.Drawing
 Imports System.Math
-Imports System.Numerics
-Imports System.Diagnostics
-Imports System.Security.Cryptography
 
 Partial Public Class frmMain
     Inherits System.Windows.Forms.Form

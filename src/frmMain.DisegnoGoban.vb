@@ -1,7 +1,6 @@
 Imports Emgu.CV
 Imports Emgu.CV.CvEnum
 Imports Emgu.CV.Structure
-Imports System.Numerics
 
 Partial Public Class frmMain
     Inherits System.Windows.Forms.Form

@@ -2,8 +2,6 @@ Imports System.Drawing.Drawing2D
 Imports Emgu.CV
 Imports Emgu.CV.CvEnum
 Imports Emgu.CV.Structure
-Imports System.Runtime.InteropServices
-Imports System.Drawing.Text
 
 Partial Public Class frmMain
     Inherits Form

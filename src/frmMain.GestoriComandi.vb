@@ -1,6 +1,4 @@
-Imports System.Drawing.Printing
 Imports System.Math
-Imports System.Runtime.Serialization.Formatters.Binary
 
 Partial Public Class frmMain
     Inherits System.Windows.Forms.Form

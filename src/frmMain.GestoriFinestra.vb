@@ -1,7 +1,5 @@
-Imports System.ComponentModel
 Imports Emgu.CV
 Imports Emgu.CV.Structure
-Imports System.Runtime.InteropServices
 
 Partial Public Class frmMain
     Inherits System.Windows.Forms.Form

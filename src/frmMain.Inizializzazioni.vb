@@ -5,8 +5,6 @@ Imports Emgu.CV.CvEnum
 Imports Emgu.CV.Structure
 Imports System.IO
 Imports System.Math
-Imports System.Numerics
-Imports PhotoKifu.modPhotoKifu
 
 Partial Public Class frmMain
     Inherits Form

@@ -1,13 +1,5 @@
 Imports System.IO
 Imports System.Math
-Imports System.Globalization.CultureInfo
-Imports Emgu
-Imports Emgu.CV
-Imports Emgu.CV.CvEnum
-Imports Emgu.CV.Structure
-Imports Emgu.CV.UI
-Imports Emgu.CV.Util
-Imports Emgu.Util
 
 Partial Public Class frmMain
 	Inherits System.Windows.Forms.Form

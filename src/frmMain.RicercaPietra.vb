@@ -1,13 +1,7 @@
-Imports Emgu
 Imports Emgu.CV
-Imports Emgu.CV.CvEnum
 Imports Emgu.CV.Structure
-Imports Emgu.CV.UI
-Imports Emgu.CV.Util
 Imports System.IO
 Imports System.Math
-Imports System.Net.Mail
-Imports System.Windows.Forms.VisualStyles.VisualStyleElement
 
 Partial Public Class frmMain
     Inherits Form

@@ -1,6 +1,4 @@
-Imports System.Drawing.Drawing2D
 Imports System.IO
-Imports System.Runtime.InteropServices
 Imports Emgu.CV
 Imports Emgu.CV.Structure
 

@@ -1,4 +1,3 @@
-Imports System.Threading
 Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
 

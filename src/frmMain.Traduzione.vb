@@ -1,7 +1,5 @@
 Imports System.IO
 Imports Emgu.CV
-Imports Emgu.CV.CvEnum
-Imports Emgu.CV.Util
 Imports Emgu.CV.Structure
 
 Partial Public Class frmMain

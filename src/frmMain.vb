@@ -1,10 +1,5 @@
-Imports System.Resources
-Imports System.Threading
 Imports Emgu.CV
 Imports Emgu.CV.Structure
-Imports Emgu.CV.CvEnum
-Imports Emgu.CV.Util
-Imports System.Runtime.InteropServices
 
 <Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>
 Partial Public Class frmMain
