@@ -77,7 +77,7 @@ Partial Public Class frmMain
         ' cmdConferma ends the loop, and other event handlers of the form can run meanwhile.
         Do While cmdConferma.Visible
             Application.DoEvents()
-            System.Threading.Thread.Sleep(R_Scarta)
+            System.Threading.Thread.Sleep(Pausa)
         Loop
 
         EffettuataCalibrazioneManuale = True

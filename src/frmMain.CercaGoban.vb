@@ -31,7 +31,7 @@ Partial Public Class frmMain
         Dim ThetaMin As Double = Double.PositiveInfinity
         Dim NumRette(1) As Integer
         Dim YVicini(4) As Double
-        Dim Somme(R_Rianalizza) As Double
+        Dim Somme(17) As Double
         Dim Norm(1) As PointF
         Dim Migliore As IndiceValore
         Dim NormaMin(1) As IndiceValore
@@ -81,7 +81,7 @@ Partial Public Class frmMain
         ' Rho step 1 px, theta step 0.25 degrees, vote threshold min side \ 12, e.g. 75 for
         ' 1200x900. OpenCV returns lines strongest first, so the Min(127, ...) loops use the 128
         ' strongest.
-        CvInvoke.HoughLines(FotoBN, RawLines, 1, PI / 720, Min(FotoBN.Width, FotoBN.Height) \ R_PassoMossa, 0, 0)
+        CvInvoke.HoughLines(FotoBN, RawLines, 1, PI / 720, Min(FotoBN.Width, FotoBN.Height) \ 12, 0, 0)
         Me.Cursor = Cursors.Default
 
         ' Line count minus one, -1 when none are found.
@@ -230,29 +230,29 @@ Partial Public Class frmMain
 
                 ' The two lines around the median gap seed the two centre slots. The extension
                 ' then fills 0 to 16 and 19 to 35.
-                Verticali(R_Rianalizza).RH = POK(CInt(Mediana.Y), VPr)
-                Verticali(R_Rianalizza).E = 0
-                Verticali(R_Rianalizza).Pn = 0
-                Verticali(R_Elabora).RH = POK(CInt(Mediana.Y) + 1, VPr)
-                Verticali(R_Elabora).E = 0
-                Verticali(R_Elabora).Pn = 0
+                Verticali(17).RH = POK(CInt(Mediana.Y), VPr)
+                Verticali(17).E = 0
+                Verticali(17).Pn = 0
+                Verticali(18).RH = POK(CInt(Mediana.Y) + 1, VPr)
+                Verticali(18).E = 0
+                Verticali(18).Pn = 0
 
                 ' ---------------- <Estensione del fascio principale> ----------------
                 Tolleranza.Y = 0.005817764F
                 ' 0.005817764 rad is one third of a degree.
                 For h = 0 To 1
-                    P1 = DuRetteCV(Trasversale, Verticali(R_Elabora - h).RH)
-                    P2 = DuRetteCV(Trasversale, Verticali(R_Rianalizza + h).RH)
-                    ' Gives +1 or -1: for h = 0 the steps go from slot R_Elabora past
-                    ' R_Rianalizza, and for h = 1 the other way.
+                    P1 = DuRetteCV(Trasversale, Verticali(18 - h).RH)
+                    P2 = DuRetteCV(Trasversale, Verticali(17 + h).RH)
+                    ' Gives +1 or -1: for h = 0 the steps go from slot 18 past 17, and for
+                    ' h = 1 the other way.
                     Conta = Sign((P2.X - P1.X) * Direzione.X + (P2.Y - P1.Y) * Direzione.Y)
-                    For i = 1 To R_Rianalizza
+                    For i = 1 To 17
                         P2 = New PointF(P2.X + Direzione.X * Mediana.X * Conta, P2.Y + Direzione.Y * Mediana.X * Conta)
                         RettaH = H2HoughDaP1P2(P2, PInfty(VPr), ShiftHS1)
                         ' A gap along the transversal shrinks to gap × |sin| of the crossing angle
                         ' when measured across the lines. The rho tolerance is 1/18 of that.
                         Tolleranza.X = CSng(Abs(Mediana.X * Math.Sin(RettaH.Y - Trasversale.Y) / 18))
-                        k = R_Rianalizza + h + i * (2 * h - 1)
+                        k = 17 + h + i * (2 * h - 1)
                         Verticali(k) = H2RettaInHS1(RettaH, Linee, Tolleranza, RetteMax)
                         ' When Pn is at most 1, the next step starts from the found line's
                         ' crossing. Otherwise it starts from the predicted point.
@@ -273,11 +273,11 @@ Partial Public Class frmMain
                         ' Conta 0, 1, 2 gives DimG 18, 12, 8, that is 19, 13 and 9 lines. The
                         ' largest size is tried first, so a 9-line fit inside a 19 board is not
                         ' taken early.
-                        DimG = Conta * Conta - 7 * Conta + R_Elabora
+                        DimG = Conta * Conta - 7 * Conta + 18
                     Else
                         DimG = NN1
                     End If
-                    For i = 0 To R_Rianalizza
+                    For i = 0 To 17
                         Somme(i) = 0
                         ' A window of DimG + 1 lines from slot i. With i up to 17 and DimG up to
                         ' 18, it ends by slot 35.
@@ -340,13 +340,13 @@ Partial Public Class frmMain
                         ' ---------------- <Estensione del fascio secondario> ----------------
                         Conta = AngoloMin.Indice + Max((NumRette(VSec) - DimG - 1) \ 2, 0)
                         For i = IndiciDiag.X - AngoloMin.Indice To IndiciDiag.Y - AngoloMin.Indice
-                            Orizzontali(R_Rianalizza + i).RH = POK(Conta + i, VSec)
-                            Orizzontali(R_Rianalizza + i).E = 0
-                            Orizzontali(R_Rianalizza + i).Pn = 0
+                            Orizzontali(17 + i).RH = POK(Conta + i, VSec)
+                            Orizzontali(17 + i).E = 0
+                            Orizzontali(17 + i).Pn = 0
                         Next i
                         For h = 0 To 1
                             k = 2 * h - 1
-                            For i = IndiciDiag.X * (1 - h) + IndiciDiag.Y * h - AngoloMin.Indice + R_Rianalizza + k To UBound(Orizzontali, 1) * h Step k
+                            For i = IndiciDiag.X * (1 - h) + IndiciDiag.Y * h - AngoloMin.Indice + 17 + k To UBound(Orizzontali, 1) * h Step k
                                 ' Along the diagonal of a square, one step moves one row for each
                                 ' column. From the crossing of the middle vertical with the
                                 ' previous line, the line towards PInfty(2) meets the next

@@ -167,10 +167,10 @@ Partial Class frmMain
             Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.lblPrimoFile.AutoSize = True
         Me.lblPrimoFile.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Bold)
-        Me.lblPrimoFile.Location = New System.Drawing.Point(2, R_TerzaSeq4)
+        Me.lblPrimoFile.Location = New System.Drawing.Point(2, 10)
         Me.lblPrimoFile.Name = "lblPrimoFile"
-        Me.lblPrimoFile.Size = New System.Drawing.Size(71, R_Mossa1PassoMossa2)
-        Me.lblPrimoFile.TabIndex = R_Scarta
+        Me.lblPrimoFile.Size = New System.Drawing.Size(71, 13)
+        Me.lblPrimoFile.TabIndex = 15
         Me.lblPrimoFile.Text = "lblPrimoFile"
         '
         'txtPrimoFile
@@ -192,8 +192,8 @@ Partial Class frmMain
         Me.lblUltimoFile.AutoSize = True
         Me.lblUltimoFile.Location = New System.Drawing.Point(2, 55)
         Me.lblUltimoFile.Name = "lblUltimoFile"
-        Me.lblUltimoFile.Size = New System.Drawing.Size(62, R_Mossa1PassoMossa2)
-        Me.lblUltimoFile.TabIndex = R_Rianalizza
+        Me.lblUltimoFile.Size = New System.Drawing.Size(62, 13)
+        Me.lblUltimoFile.TabIndex = 17
         Me.lblUltimoFile.Text = "lblUltimoFile"
         '
         'txtUltimoFile
@@ -204,7 +204,7 @@ Partial Class frmMain
         Me.txtUltimoFile.Location = New System.Drawing.Point(5, 71)
         Me.txtUltimoFile.Name = "txtUltimoFile"
         Me.txtUltimoFile.Size = New System.Drawing.Size(328, 20)
-        Me.txtUltimoFile.TabIndex = R_Elabora
+        Me.txtUltimoFile.TabIndex = 18
         '
         'chkSGF
         '
@@ -213,7 +213,7 @@ Partial Class frmMain
         Me.chkSGF.CheckState = System.Windows.Forms.CheckState.Checked
         Me.chkSGF.Location = New System.Drawing.Point(358, 28)
         Me.chkSGF.Name = "chkSGF"
-        Me.chkSGF.Size = New System.Drawing.Size(450, R_Elabora)
+        Me.chkSGF.Size = New System.Drawing.Size(450, 18)
         Me.chkSGF.TabIndex = 20
         Me.chkSGF.Text = "chkSGF"
         Me.chkSGF.UseVisualStyleBackColor = True
@@ -248,9 +248,9 @@ Partial Class frmMain
         Me.lblDPI.AutoSize = True
         Me.lblDPI.Enabled = False
         Me.lblDPI.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!)
-        Me.lblDPI.Location = New System.Drawing.Point(392, R_QuartaSeq4)
+        Me.lblDPI.Location = New System.Drawing.Point(392, 11)
         Me.lblDPI.Name = "lblDPI"
-        Me.lblDPI.Size = New System.Drawing.Size(35, R_Mossa1PassoMossa2)
+        Me.lblDPI.Size = New System.Drawing.Size(35, 13)
         Me.lblDPI.TabIndex = 26
         Me.lblDPI.Text = "lblDPI"
         '
@@ -280,7 +280,7 @@ Partial Class frmMain
         Me.chkKifu.CheckState = System.Windows.Forms.CheckState.Checked
         Me.chkKifu.Location = New System.Drawing.Point(9, 29)
         Me.chkKifu.Name = "chkKifu"
-        Me.chkKifu.Size = New System.Drawing.Size(62, R_Rianalizza)
+        Me.chkKifu.Size = New System.Drawing.Size(62, 17)
         Me.chkKifu.TabIndex = 22
         Me.chkKifu.Text = "chkKifu"
         Me.chkKifu.UseVisualStyleBackColor = True
@@ -290,9 +290,9 @@ Partial Class frmMain
         Me.lblLarghezza.AutoSize = True
         Me.lblLarghezza.Enabled = False
         Me.lblLarghezza.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!)
-        Me.lblLarghezza.Location = New System.Drawing.Point(232, R_QuartaSeq4)
+        Me.lblLarghezza.Location = New System.Drawing.Point(232, 11)
         Me.lblLarghezza.Name = "lblLarghezza"
-        Me.lblLarghezza.Size = New System.Drawing.Size(66, R_Mossa1PassoMossa2)
+        Me.lblLarghezza.Size = New System.Drawing.Size(66, 13)
         Me.lblLarghezza.TabIndex = 23
         Me.lblLarghezza.Text = "lblLarghezza"
         '
@@ -300,7 +300,7 @@ Partial Class frmMain
         '
         Me.cmdElabora.ImageKey = "cmdPlay.png"
         Me.cmdElabora.ImageList = Me.imlBottoni
-        Me.cmdElabora.Location = New System.Drawing.Point(8, R_Mossa2PassoMossa1)
+        Me.cmdElabora.Location = New System.Drawing.Point(8, 14)
         Me.cmdElabora.Name = "cmdElabora"
         Me.cmdElabora.Size = New System.Drawing.Size(40, 40)
         Me.cmdElabora.TabIndex = 43
@@ -382,7 +382,7 @@ Partial Class frmMain
         Me.lblTitolo.AutoSize = True
         Me.lblTitolo.Location = New System.Drawing.Point(678, 112)
         Me.lblTitolo.Name = "lblTitolo"
-        Me.lblTitolo.Size = New System.Drawing.Size(43, R_Mossa1PassoMossa2)
+        Me.lblTitolo.Size = New System.Drawing.Size(43, 13)
         Me.lblTitolo.TabIndex = 76
         Me.lblTitolo.Text = "lblTitolo"
         '
@@ -405,7 +405,7 @@ Partial Class frmMain
         Me.lblByoyomi.AutoSize = True
         Me.lblByoyomi.Location = New System.Drawing.Point(462, 67)
         Me.lblByoyomi.Name = "lblByoyomi"
-        Me.lblByoyomi.Size = New System.Drawing.Size(56, R_Mossa1PassoMossa2)
+        Me.lblByoyomi.Size = New System.Drawing.Size(56, 13)
         Me.lblByoyomi.TabIndex = 64
         Me.lblByoyomi.Text = "lblByoyomi"
         '
@@ -414,7 +414,7 @@ Partial Class frmMain
         Me.lblEsito.AutoSize = True
         Me.lblEsito.Location = New System.Drawing.Point(715, 67)
         Me.lblEsito.Name = "lblEsito"
-        Me.lblEsito.Size = New System.Drawing.Size(40, R_Mossa1PassoMossa2)
+        Me.lblEsito.Size = New System.Drawing.Size(40, 13)
         Me.lblEsito.TabIndex = 66
         Me.lblEsito.Text = "lblEsito"
         '
@@ -438,7 +438,7 @@ Partial Class frmMain
         Me.lblTempo.AutoSize = True
         Me.lblTempo.Location = New System.Drawing.Point(326, 67)
         Me.lblTempo.Name = "lblTempo"
-        Me.lblTempo.Size = New System.Drawing.Size(50, R_Mossa1PassoMossa2)
+        Me.lblTempo.Size = New System.Drawing.Size(50, 13)
         Me.lblTempo.TabIndex = 62
         Me.lblTempo.Text = "lblTempo"
         '
@@ -447,7 +447,7 @@ Partial Class frmMain
         Me.lblTurno.AutoSize = True
         Me.lblTurno.Location = New System.Drawing.Point(510, 112)
         Me.lblTurno.Name = "lblTurno"
-        Me.lblTurno.Size = New System.Drawing.Size(45, R_Mossa1PassoMossa2)
+        Me.lblTurno.Size = New System.Drawing.Size(45, 13)
         Me.lblTurno.TabIndex = 74
         Me.lblTurno.Text = "lblTurno"
         '
@@ -473,7 +473,7 @@ Partial Class frmMain
         Me.lblRegole.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Bold)
         Me.lblRegole.Location = New System.Drawing.Point(174, 67)
         Me.lblRegole.Name = "lblRegole"
-        Me.lblRegole.Size = New System.Drawing.Size(60, R_Mossa1PassoMossa2)
+        Me.lblRegole.Size = New System.Drawing.Size(60, 13)
         Me.lblRegole.TabIndex = 60
         Me.lblRegole.Text = "lblRegole"
         '
@@ -482,7 +482,7 @@ Partial Class frmMain
         Me.lblLuogo.AutoSize = True
         Me.lblLuogo.Location = New System.Drawing.Point(6, 112)
         Me.lblLuogo.Name = "lblLuogo"
-        Me.lblLuogo.Size = New System.Drawing.Size(47, R_Mossa1PassoMossa2)
+        Me.lblLuogo.Size = New System.Drawing.Size(47, 13)
         Me.lblLuogo.TabIndex = 68
         Me.lblLuogo.Text = "lblLuogo"
         '
@@ -508,7 +508,7 @@ Partial Class frmMain
         Me.lblKomi.AutoSize = True
         Me.lblKomi.Location = New System.Drawing.Point(6, 67)
         Me.lblKomi.Name = "lblKomi"
-        Me.lblKomi.Size = New System.Drawing.Size(40, R_Mossa1PassoMossa2)
+        Me.lblKomi.Size = New System.Drawing.Size(40, 13)
         Me.lblKomi.TabIndex = 56
         Me.lblKomi.Text = "lblKomi"
         '
@@ -517,7 +517,7 @@ Partial Class frmMain
         Me.lblData.AutoSize = True
         Me.lblData.Location = New System.Drawing.Point(166, 112)
         Me.lblData.Name = "lblData"
-        Me.lblData.Size = New System.Drawing.Size(40, R_Mossa1PassoMossa2)
+        Me.lblData.Size = New System.Drawing.Size(40, 13)
         Me.lblData.TabIndex = 70
         Me.lblData.Text = "lblData"
         '
@@ -543,7 +543,7 @@ Partial Class frmMain
         Me.lblEvento.AutoSize = True
         Me.lblEvento.Location = New System.Drawing.Point(334, 112)
         Me.lblEvento.Name = "lblEvento"
-        Me.lblEvento.Size = New System.Drawing.Size(51, R_Mossa1PassoMossa2)
+        Me.lblEvento.Size = New System.Drawing.Size(51, 13)
         Me.lblEvento.TabIndex = 72
         Me.lblEvento.Text = "lblEvento"
         '
@@ -552,7 +552,7 @@ Partial Class frmMain
         Me.lblHandicap.AutoSize = True
         Me.lblHandicap.Location = New System.Drawing.Point(86, 67)
         Me.lblHandicap.Name = "lblHandicap"
-        Me.lblHandicap.Size = New System.Drawing.Size(63, R_Mossa1PassoMossa2)
+        Me.lblHandicap.Size = New System.Drawing.Size(63, 13)
         Me.lblHandicap.TabIndex = 58
         Me.lblHandicap.Text = "lblHandicap"
         '
@@ -568,7 +568,7 @@ Partial Class frmMain
         Me.lblTeamBianco.AutoSize = True
         Me.lblTeamBianco.Location = New System.Drawing.Point(278, 21)
         Me.lblTeamBianco.Name = "lblTeamBianco"
-        Me.lblTeamBianco.Size = New System.Drawing.Size(77, R_Mossa1PassoMossa2)
+        Me.lblTeamBianco.Size = New System.Drawing.Size(77, 13)
         Me.lblTeamBianco.TabIndex = 49
         Me.lblTeamBianco.Text = "lblTeamBianco"
         '
@@ -584,7 +584,7 @@ Partial Class frmMain
         Me.lblTeamNero.AutoSize = True
         Me.lblTeamNero.Location = New System.Drawing.Point(715, 21)
         Me.lblTeamNero.Name = "lblTeamNero"
-        Me.lblTeamNero.Size = New System.Drawing.Size(67, R_Mossa1PassoMossa2)
+        Me.lblTeamNero.Size = New System.Drawing.Size(67, 13)
         Me.lblTeamNero.TabIndex = 54
         Me.lblTeamNero.Text = "lblTeamNero"
         '
@@ -604,7 +604,7 @@ Partial Class frmMain
         Me.cboRankBianco.Location = New System.Drawing.Point(209, 37)
         Me.cboRankBianco.Name = "cboRankBianco"
         Me.cboRankBianco.Size = New System.Drawing.Size(64, 21)
-        Me.cboRankBianco.TabIndex = DP
+        Me.cboRankBianco.TabIndex = 48
         '
         'txtNero
         '
@@ -618,7 +618,7 @@ Partial Class frmMain
         Me.lblNero.AutoSize = True
         Me.lblNero.Location = New System.Drawing.Point(443, 21)
         Me.lblNero.Name = "lblNero"
-        Me.lblNero.Size = New System.Drawing.Size(40, R_Mossa1PassoMossa2)
+        Me.lblNero.Size = New System.Drawing.Size(40, 13)
         Me.lblNero.TabIndex = 51
         Me.lblNero.Text = "lblNero"
         '
@@ -634,7 +634,7 @@ Partial Class frmMain
         Me.lblBianco.AutoSize = True
         Me.lblBianco.Location = New System.Drawing.Point(6, 21)
         Me.lblBianco.Name = "lblBianco"
-        Me.lblBianco.Size = New System.Drawing.Size(50, R_Mossa1PassoMossa2)
+        Me.lblBianco.Size = New System.Drawing.Size(50, 13)
         Me.lblBianco.TabIndex = 46
         Me.lblBianco.Text = "lblBianco"
         '
@@ -715,12 +715,12 @@ Partial Class frmMain
         Me.trbMosse.AutoSize = False
         Me.trbMosse.BackColor = System.Drawing.SystemColors.Window
         Me.trbMosse.Enabled = False
-        Me.trbMosse.LargeChange = R_TerzaSeq4
+        Me.trbMosse.LargeChange = 10
         Me.trbMosse.Location = New System.Drawing.Point(9, 302)
         Me.trbMosse.Name = "trbMosse"
         Me.trbMosse.Size = New System.Drawing.Size(173, 30)
         Me.trbMosse.TabIndex = 8
-        Me.trbMosse.TickFrequency = R_TerzaSeq4
+        Me.trbMosse.TickFrequency = 10
         '
         'cmd0
         '
@@ -729,7 +729,7 @@ Partial Class frmMain
         Me.cmd0.Location = New System.Drawing.Point(220, 301)
         Me.cmd0.Name = "cmd0"
         Me.cmd0.Size = New System.Drawing.Size(32, 32)
-        Me.cmd0.TabIndex = R_TerzaSeq4
+        Me.cmd0.TabIndex = 10
         Me.cmd0.UseVisualStyleBackColor = True
         '
         'cmdDX
@@ -739,7 +739,7 @@ Partial Class frmMain
         Me.cmdDX.Location = New System.Drawing.Point(251, 301)
         Me.cmdDX.Name = "cmdDX"
         Me.cmdDX.Size = New System.Drawing.Size(32, 32)
-        Me.cmdDX.TabIndex = R_QuartaSeq4
+        Me.cmdDX.TabIndex = 11
         Me.cmdDX.UseVisualStyleBackColor = True
         '
         'cmdSX
@@ -808,7 +808,7 @@ Partial Class frmMain
         Me.lstMosse.Name = "lstMosse"
         Me.lstMosse.RowHeadersVisible = False
         Me.lstMosse.RowHeadersWidth = 24
-        Me.lstMosse.RowTemplate.Height = R_Elabora
+        Me.lstMosse.RowTemplate.Height = 18
         Me.lstMosse.ScrollBars = System.Windows.Forms.ScrollBars.Vertical
         Me.lstMosse.ShowCellToolTips = False
         Me.lstMosse.Size = New System.Drawing.Size(118, 517)
@@ -850,7 +850,7 @@ Partial Class frmMain
         '
         Me.lblStatus.AutoSize = False
         Me.lblStatus.Name = "lblStatus"
-        Me.lblStatus.Size = New System.Drawing.Size(320, R_Rianalizza)
+        Me.lblStatus.Size = New System.Drawing.Size(320, 17)
         Me.lblStatus.Text = "lblStatus"
         Me.lblStatus.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
         '
@@ -873,7 +873,7 @@ Partial Class frmMain
         Me.tabContenitore.Name = "tabContenitore"
         Me.tabContenitore.SelectedIndex = 0
         Me.tabContenitore.Size = New System.Drawing.Size(823, 123)
-        Me.tabContenitore.TabIndex = R_Mossa2PassoMossa1
+        Me.tabContenitore.TabIndex = 14
         '
         'tabOpzioni
         '
@@ -899,7 +899,7 @@ Partial Class frmMain
         Me.chkPK.CheckState = System.Windows.Forms.CheckState.Checked
         Me.chkPK.Location = New System.Drawing.Point(358, 9)
         Me.chkPK.Name = "chkPK"
-        Me.chkPK.Size = New System.Drawing.Size(142, R_Rianalizza)
+        Me.chkPK.Size = New System.Drawing.Size(142, 17)
         Me.chkPK.TabIndex = 19
         Me.chkPK.Text = "chkPK"
         Me.chkPK.UseVisualStyleBackColor = True
@@ -935,9 +935,9 @@ Partial Class frmMain
         '
         Me.lblPausa.AutoSize = True
         Me.lblPausa.Enabled = False
-        Me.lblPausa.Location = New System.Drawing.Point(541, R_TerzaSeq4)
+        Me.lblPausa.Location = New System.Drawing.Point(541, 10)
         Me.lblPausa.Name = "lblPausa"
-        Me.lblPausa.Size = New System.Drawing.Size(47, R_Mossa1PassoMossa2)
+        Me.lblPausa.Size = New System.Drawing.Size(47, 13)
         Me.lblPausa.TabIndex = 108
         Me.lblPausa.Text = "lblPausa"
         '
@@ -946,7 +946,7 @@ Partial Class frmMain
         Me.fraLingua.Controls.Add(Me.optKO)
         Me.fraLingua.Controls.Add(Me.optIT)
         Me.fraLingua.Controls.Add(Me.optEN)
-        Me.fraLingua.Location = New System.Drawing.Point(-3, R_TerzaSeq4)
+        Me.fraLingua.Location = New System.Drawing.Point(-3, 10)
         Me.fraLingua.Name = "fraLingua"
         Me.fraLingua.Size = New System.Drawing.Size(140, 100)
         Me.fraLingua.TabIndex = 100
@@ -962,7 +962,7 @@ Partial Class frmMain
         Me.optKO.ImageList = Me.imlFlags
         Me.optKO.Location = New System.Drawing.Point(8, 62)
         Me.optKO.Name = "optKO"
-        Me.optKO.Size = New System.Drawing.Size(77, R_Rianalizza)
+        Me.optKO.Size = New System.Drawing.Size(77, 17)
         Me.optKO.TabIndex = 103
         Me.optKO.TabStop = True
         Me.optKO.Text = "한국어"
@@ -985,7 +985,7 @@ Partial Class frmMain
         Me.optIT.ImageList = Me.imlFlags
         Me.optIT.Location = New System.Drawing.Point(8, 43)
         Me.optIT.Name = "optIT"
-        Me.optIT.Size = New System.Drawing.Size(75, R_Rianalizza)
+        Me.optIT.Size = New System.Drawing.Size(75, 17)
         Me.optIT.TabIndex = 102
         Me.optIT.TabStop = True
         Me.optIT.Text = "Italiano"
@@ -1000,7 +1000,7 @@ Partial Class frmMain
         Me.optEN.ImageList = Me.imlFlags
         Me.optEN.Location = New System.Drawing.Point(8, 24)
         Me.optEN.Name = "optEN"
-        Me.optEN.Size = New System.Drawing.Size(75, R_Rianalizza)
+        Me.optEN.Size = New System.Drawing.Size(75, 17)
         Me.optEN.TabIndex = 101
         Me.optEN.TabStop = True
         Me.optEN.Text = "English"
@@ -1012,7 +1012,7 @@ Partial Class frmMain
         Me.fraVisualizzazione.Controls.Add(Me.chkDecorazioni)
         Me.fraVisualizzazione.Controls.Add(Me.chkRettifica)
         Me.fraVisualizzazione.Controls.Add(Me.chkMostraFoto)
-        Me.fraVisualizzazione.Location = New System.Drawing.Point(153, R_TerzaSeq4)
+        Me.fraVisualizzazione.Location = New System.Drawing.Point(153, 10)
         Me.fraVisualizzazione.Name = "fraVisualizzazione"
         Me.fraVisualizzazione.Size = New System.Drawing.Size(375, 100)
         Me.fraVisualizzazione.TabIndex = 104
@@ -1024,7 +1024,7 @@ Partial Class frmMain
         Me.chkDecorazioni.AutoSize = True
         Me.chkDecorazioni.Location = New System.Drawing.Point(26, 44)
         Me.chkDecorazioni.Name = "chkDecorazioni"
-        Me.chkDecorazioni.Size = New System.Drawing.Size(100, R_Rianalizza)
+        Me.chkDecorazioni.Size = New System.Drawing.Size(100, 17)
         Me.chkDecorazioni.TabIndex = 106
         Me.chkDecorazioni.Text = "chkDecorazioni"
         Me.chkDecorazioni.UseVisualStyleBackColor = True
@@ -1034,7 +1034,7 @@ Partial Class frmMain
         Me.chkRettifica.AutoSize = True
         Me.chkRettifica.Location = New System.Drawing.Point(8, 63)
         Me.chkRettifica.Name = "chkRettifica"
-        Me.chkRettifica.Size = New System.Drawing.Size(83, R_Rianalizza)
+        Me.chkRettifica.Size = New System.Drawing.Size(83, 17)
         Me.chkRettifica.TabIndex = 107
         Me.chkRettifica.Tag = "False"
         Me.chkRettifica.Text = "chkRettifica"
@@ -1048,7 +1048,7 @@ Partial Class frmMain
         Me.chkMostraFoto.CheckState = System.Windows.Forms.CheckState.Checked
         Me.chkMostraFoto.Location = New System.Drawing.Point(8, 25)
         Me.chkMostraFoto.Name = "chkMostraFoto"
-        Me.chkMostraFoto.Size = New System.Drawing.Size(97, R_Rianalizza)
+        Me.chkMostraFoto.Size = New System.Drawing.Size(97, 17)
         Me.chkMostraFoto.TabIndex = 105
         Me.chkMostraFoto.Text = "chkMostraFoto"
         Me.chkMostraFoto.UseVisualStyleBackColor = True
@@ -1073,7 +1073,7 @@ Partial Class frmMain
         Me.chkMassimizza.CheckAlign = System.Drawing.ContentAlignment.TopLeft
         Me.chkMassimizza.Location = New System.Drawing.Point(543, 54)
         Me.chkMassimizza.Name = "chkMassimizza"
-        Me.chkMassimizza.Size = New System.Drawing.Size(264, DP)
+        Me.chkMassimizza.Size = New System.Drawing.Size(264, 48)
         Me.chkMassimizza.TabIndex = 110
         Me.chkMassimizza.Text = "chkMassimizza"
         Me.chkMassimizza.TextAlign = System.Drawing.ContentAlignment.TopLeft
@@ -1257,7 +1257,7 @@ Partial Class frmMain
         Me.lblSituazione.BackColor = System.Drawing.Color.Transparent
         Me.lblSituazione.Image = CType(resources.GetObject("lblSituazione.Image"), System.Drawing.Image)
         Me.lblSituazione.ImageAlign = System.Drawing.ContentAlignment.BottomCenter
-        Me.lblSituazione.Location = New System.Drawing.Point(2, R_TerzaSeq4)
+        Me.lblSituazione.Location = New System.Drawing.Point(2, 10)
         Me.lblSituazione.Name = "lblSituazione"
         Me.lblSituazione.Size = New System.Drawing.Size(109, 89)
         Me.lblSituazione.TabIndex = 200

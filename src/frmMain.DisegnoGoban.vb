@@ -413,7 +413,7 @@ Partial Public Class frmMain
             Next
             MG(2).ROI = Nothing
             If Equals(picFoto.Image, picFoto.InitialImage) Then
-                CvInvoke.Rectangle(MG(2), New Rectangle(X + (R_TerzaSeq4 * Dim1) + (Dim1 \ 4), Y + (9 * Dim1) + (Dim1 \ 3), Dim1 \ 2, Dim1 \ 3), New Bgr(Drawing.Color.Red).MCvScalar, -1, LineType.EightConnected)
+                CvInvoke.Rectangle(MG(2), New Rectangle(X + (10 * Dim1) + (Dim1 \ 4), Y + (9 * Dim1) + (Dim1 \ 3), Dim1 \ 2, Dim1 \ 3), New Bgr(Drawing.Color.Red).MCvScalar, -1, LineType.EightConnected)
             End If
             If Partita.Precedenti(n) + Partita.Quante(n) > 0 Then
                 For g As Integer = 0 To lstMosse.Rows.Count - 1

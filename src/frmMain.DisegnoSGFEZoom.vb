@@ -197,13 +197,13 @@ Partial Public Class frmMain
         ' 1200 and Y 200 − 60 = 140; the bottom corners are at X 1400 and 200 and Y 1050 − 60 =
         ' 990.
         Goban(0, 0).X = X \ 2
-        Goban(0, 0).Y = H \ 3 - H \ R_TerzaSeq4
+        Goban(0, 0).Y = H \ 3 - H \ 10
         Goban(NN1, 0).X = 3 * X \ 2
-        Goban(NN1, 0).Y = H \ 3 - H \ R_TerzaSeq4
+        Goban(NN1, 0).Y = H \ 3 - H \ 10
         Goban(NN1, NN1).X = 7 * X \ 4
-        Goban(NN1, NN1).Y = 7 * H \ 4 - H \ R_TerzaSeq4
+        Goban(NN1, NN1).Y = 7 * H \ 4 - H \ 10
         Goban(0, NN1).X = X \ 4
-        Goban(0, NN1).Y = 7 * H \ 4 - H \ R_TerzaSeq4
+        Goban(0, NN1).Y = 7 * H \ 4 - H \ 10
         ' Only the four corners are set in this method. The drawing below also reads inner points
         ' such as Goban(1, 1).
         Call CalcolaGriglia(True)
@@ -226,7 +226,7 @@ Partial Public Class frmMain
             G.DrawLine(Penna, Goban(I, 0), Goban(I, NN1))
             G.DrawLine(Penna, Goban(0, I), Goban(NN1, I))
         Next
-        W = (NxN * NxN - R_PassoMossa * NxN + 107) \ 40
+        W = (NxN * NxN - 12 * NxN + 107) \ 40
         For J = NN1 \ 2 - W To NN1 \ 2 + W Step W
             For I = NN1 \ 2 - W To NN1 \ 2 + W Step W
                 ' The dot diameter is the stone size / 5.625, so the radius is / 11.25.

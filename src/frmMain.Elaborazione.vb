@@ -56,7 +56,7 @@ Partial Public Class frmMain
                 Status = "Pause" : Numero = NumeroAttuale
                 cmdElabora.Enabled = True : Enabler(True, False) : cmdSavePK.Enabled = chkPK.Checked
                 Do While Semaforo = 0
-                    Application.DoEvents() : Thread.Sleep(R_Scarta)
+                    Application.DoEvents() : Thread.Sleep(Pausa)
                 Loop
                 ' The list may have been edited during the pause.
                 Numero = NumeroAttuale + 1 : Mosse = MossaAttuale + 1
@@ -97,7 +97,7 @@ Partial Public Class frmMain
             Foto += 1
             Dim Fine As DateTime = Now.AddSeconds(CInt(2 ^ (trbPausa.Value - 1)) / 2)
             Do While Now < Fine And Semaforo = 1
-                Application.DoEvents() : Thread.Sleep(R_Scarta)
+                Application.DoEvents() : Thread.Sleep(Pausa)
             Loop
             Numero += 1
         Loop
@@ -122,7 +122,7 @@ Partial Public Class frmMain
 
     ''' <summary>The hoshi: a 3x3 lattice d lines either side of the centre, as InizializzaMiniGoban draws it.</summary>
     Private Sub CalcolaHoshi()
-        Dim d As Integer = (NxN * NxN - R_PassoMossa * NxN + 107) \ 40
+        Dim d As Integer = (NxN * NxN - 12 * NxN + 107) \ 40
         Hoshi = ""
         For x As Integer = -d To d Step d
             For y As Integer = -d To d Step d
@@ -133,7 +133,7 @@ Partial Public Class frmMain
 
     ''' <summary>Empties frame n and gives it the position of frame n - 1.</summary>
     Private Sub PuliziaFotogramma(ByVal n As Integer)
-        For i As Integer = 0 To R_TerzaSeq4 - 1
+        For i As Integer = 0 To 9
             Partita.Ins(n, i) = Point.Empty
         Next i
         Partita.Quante(n) = 0 : Partita.Precedenti(n) = Mosse - 1
@@ -345,7 +345,7 @@ Partial Public Class frmMain
 
         Risposta = R_Nessuna
         Do While Risposta = R_Nessuna And Semaforo <> Rosso
-            Application.DoEvents() : Thread.Sleep(R_Scarta)
+            Application.DoEvents() : Thread.Sleep(Pausa)
         Loop
 
         Dim Risultato As Integer = Risposta

@@ -107,25 +107,25 @@ Partial Public Class frmMain
         txtNero.Left = DR(8) + w(0) + w(1) : txtNero.Width = DR(7) + w(2)
         lblNero.Left = txtNero.Left + DR(1)
         cboRankNero.Left = DR(9) + w(0) + w(1) + w(2)
-        txtTeamNero.Left = DR(R_QuartaSeq4) + w(0) + w(1) + w(2) : txtTeamNero.Width = DR(R_TerzaSeq4) + w(3)
+        txtTeamNero.Left = DR(11) + w(0) + w(1) + w(2) : txtTeamNero.Width = DR(10) + w(3)
         lblTeamNero.Left = txtTeamNero.Left + DR(1)
 
-        w(0) = x \ R_TerzaSeq4 : w(1) = x \ R_TerzaSeq4 : w(2) = x \ 5 : w(4) = x \ R_TerzaSeq4
+        w(0) = x \ 10 : w(1) = x \ 10 : w(2) = x \ 5 : w(4) = x \ 10
         w(3) = x - w(0) - w(1) - w(2) - w(4)
-        cboKomi.Left = DR(R_PassoMossa) : cboKomi.Width = DR(R_Mossa1PassoMossa2) + w(0)
+        cboKomi.Left = DR(12) : cboKomi.Width = DR(13) + w(0)
         lblKomi.Left = cboKomi.Left + DR(1)
-        cboHandicap.Left = DR(R_Mossa2PassoMossa1) + w(0)
+        cboHandicap.Left = DR(14) + w(0)
         lblHandicap.Left = cboHandicap.Left + DR(1)
-        cboRegole.Left = DR(R_Scarta) + w(0) : cboRegole.Width = DR(16) + w(1)
+        cboRegole.Left = DR(15) + w(0) : cboRegole.Width = DR(16) + w(1)
         lblRegole.Left = cboRegole.Left + DR(1)
-        txtTempo.Left = DR(R_Rianalizza) + w(0) + w(1) : txtTempo.Width = DR(R_Elabora) + w(2)
+        txtTempo.Left = DR(17) + w(0) + w(1) : txtTempo.Width = DR(18) + w(2)
         lblTempo.Left = txtTempo.Left + DR(1)
         txtByoyomi.Left = DR(19) + w(0) + w(1) + w(2) : txtByoyomi.Width = DR(20) + w(3)
         lblByoyomi.Left = txtByoyomi.Left + DR(1)
         cboEsito.Left = DR(21) + w(0) + w(1) + w(2) + w(3) : cboEsito.Width = DR(22) + w(4)
         lblEsito.Left = cboEsito.Left + DR(1)
 
-        w(0) = x \ R_TerzaSeq4 : w(1) = x \ 5 : w(2) = x \ 5 : w(3) = x \ R_TerzaSeq4
+        w(0) = x \ 10 : w(1) = x \ 5 : w(2) = x \ 5 : w(3) = x \ 10
         w(4) = x - w(0) - w(1) - w(2) - w(3)
         txtLuogo.Left = DR(23) : txtLuogo.Width = DR(24) + w(0)
         lblLuogo.Left = txtLuogo.Left + DR(1)
@@ -195,7 +195,7 @@ Partial Public Class frmMain
                         If SpaziaturaHT Then
                             SpaziaturaHT = False
                         Else
-                            NxN = R_Mossa1PassoMossa2
+                            NxN = 13
                             ' Computed spacing is offered only when SpaziHT holds a stored spacing
                             ' for this size: row 19 names the size and all four values are
                             ' positive.
@@ -359,13 +359,13 @@ Partial Public Class frmMain
         DR(7) = txtNero.Width
         DR(8) = txtNero.Left
         DR(9) = cboRankNero.Left
-        DR(R_TerzaSeq4) = txtTeamNero.Width
-        DR(R_QuartaSeq4) = txtTeamNero.Left
+        DR(10) = txtTeamNero.Width
+        DR(11) = txtTeamNero.Left
 
-        DR(R_PassoMossa) = cboKomi.Left : DR(R_Mossa1PassoMossa2) = cboKomi.Width
-        DR(R_Mossa2PassoMossa1) = cboHandicap.Left
-        DR(R_Scarta) = cboRegole.Left : DR(16) = cboRegole.Width
-        DR(R_Rianalizza) = txtTempo.Left : DR(R_Elabora) = txtTempo.Width
+        DR(12) = cboKomi.Left : DR(13) = cboKomi.Width
+        DR(14) = cboHandicap.Left
+        DR(15) = cboRegole.Left : DR(16) = cboRegole.Width
+        DR(17) = txtTempo.Left : DR(18) = txtTempo.Width
         DR(19) = txtByoyomi.Left : DR(20) = txtByoyomi.Width
         DR(21) = cboEsito.Left : DR(22) = cboEsito.Width
 
@@ -398,7 +398,7 @@ Partial Public Class frmMain
         If z > 24 Then
             picIcona.Width = z \ 2 : picIcona.Height = z \ 2
             picIcona.Left = fraPartita.Left + (fraPartita.Width - picIcona.Width) \ 2
-            picIcona.Top = fraPartita.Top + fraPartita.Height + (z - picIcona.Height) \ 2 + R_QuartaSeq4
+            picIcona.Top = fraPartita.Top + fraPartita.Height + (z - picIcona.Height) \ 2 + 11
             If picIcona.Visible = False Then picIcona.Visible = True
         Else
             If picIcona.Visible Then picIcona.Visible = False

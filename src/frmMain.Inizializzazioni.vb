@@ -245,7 +245,7 @@ Partial Public Class frmMain
 
         ' A negative NN1 means the board size is not yet known, so it defaults to 19x19.
         If NN1 < 0 Then
-            NN1 = R_Elabora
+            NN1 = 18
             NxN = 19
         End If
 
@@ -313,9 +313,9 @@ Partial Public Class frmMain
                 MGPietre(1) = FotoTmp.Copy
                 NoHoshi = 2
             Case 13
-                FotoTmp.ROI = New Rectangle(R_Mossa1PassoMossa2, 0, Dim_Goban, Dim_Goban)
+                FotoTmp.ROI = New Rectangle(13, 0, Dim_Goban, Dim_Goban)
                 MGPietre(0) = FotoTmp.Copy
-                FotoTmp.ROI = New Rectangle(R_Mossa1PassoMossa2, Dim_Goban, Dim_Goban, Dim_Goban)
+                FotoTmp.ROI = New Rectangle(13, Dim_Goban, Dim_Goban, Dim_Goban)
                 MGPietre(1) = FotoTmp.Copy
                 NoHoshi = 3
             Case 19
@@ -347,7 +347,7 @@ Partial Public Class frmMain
             gMG.DrawLine(pMG, OX + J * Dim_Goban, OY, OX + J * Dim_Goban, OY + NN1 * Dim_Goban)
         Next
 
-        DB = (NxN * NxN - R_PassoMossa * NxN + 107) \ 40
+        DB = (NxN * NxN - 12 * NxN + 107) \ 40
         ' Hoshi dots go on a 3x3 lattice spaced DB lines either side of the centre.
         For X0 = -DB To DB Step DB
             For X1 = -DB To DB Step DB
@@ -401,8 +401,8 @@ Partial Public Class frmMain
             trbMosse.TickFrequency = 20
             trbMosse.LargeChange = 20
         Else
-            trbMosse.TickFrequency = R_TerzaSeq4
-            trbMosse.LargeChange = R_TerzaSeq4
+            trbMosse.TickFrequency = 10
+            trbMosse.LargeChange = 10
         End If
 
         ' TrackBar.Value throws if set outside Minimum..Maximum, so the move number is clamped
@@ -536,7 +536,7 @@ Partial Public Class frmMain
             CV_Autogamma(FileAttuale)
             FotoBN = CV_DifferenceOfGaussians(FileAttuale)
             ' Ridimensiona la Foto per evitare elaborazioni troppo lunghe
-            If FileAttuale.Width > LatoMax Or FileAttuale.Height > LatoMax Then FileAttuale = FileAttuale.Resize(Min(1600 / FileAttuale.Width, 1600 / FileAttuale.Height), Inter.Area)
+            If FileAttuale.Width > LatoMax Or FileAttuale.Height > LatoMax Then FileAttuale = FileAttuale.Resize(Min(LatoMax / FileAttuale.Width, LatoMax / FileAttuale.Height), Inter.Area)
             ' In fase di Test, quando R_Rettangolo<>0, la foto è ancora rettangolare e non è nota NN1,
             ' quindi si salta AMR
             FotoRettRosso = FileAttuale.Clone
@@ -544,7 +544,7 @@ Partial Public Class frmMain
 
             ' Siamo in elaborazione (anche errata, ma senza R_Elabora forzato);
             ' Ridimensiona la Foto e ne autocorregge il gamma
-            If FileAttuale.Width > LatoMax Or FileAttuale.Height > LatoMax Then FileAttuale = FileAttuale.Resize(Min(1600 / FileAttuale.Width, 1600 / FileAttuale.Height), Inter.Area)
+            If FileAttuale.Width > LatoMax Or FileAttuale.Height > LatoMax Then FileAttuale = FileAttuale.Resize(Min(LatoMax / FileAttuale.Width, LatoMax / FileAttuale.Height), Inter.Area)
             CV_Autogamma(FileAttuale)
             ' Se è attiva, applica A.M.R.
             FotoBN = CV_DifferenceOfGaussians(FileAttuale)

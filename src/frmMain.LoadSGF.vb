@@ -45,11 +45,11 @@ Partial Public Class frmMain
             ' is reported as a corrupt file.
             NxN = Val(ValoreCampoSGF(str1, j + 3, False))
             NN1 = NxN - 1
-            If NxN <> 9 And NxN <> R_Mossa1PassoMossa2 And NxN <> 19 Then Error 666
+            If NxN <> 9 And NxN <> 13 And NxN <> 19 Then Error 666
             InizializzaMiniGoban()
         Else
             NxN = 19
-            NN1 = R_Elabora
+            NN1 = 18
         End If
         ' From here on the handler is off, so errors in the UI updates below go to the caller
         ' instead of resetting the form.
@@ -354,7 +354,7 @@ OpenSGF_Error:
         ' controls re-enabled.
         While cmdOK.Visible = True
             Application.DoEvents()
-            Thread.Sleep(R_Scarta)
+            Thread.Sleep(Pausa)
         End While
         fraInformazioni.Enabled = True : fraPartita.Enabled = True : lstMosse.Enabled = True
         cmdAggiungi.Enabled = True : cmdTogli.Enabled = True

@@ -354,7 +354,7 @@ Partial Public Class frmMain
 			Next j
 			' Checks the position in the previous photo. Example: with NN1 = 18, the limit is 1
 			' empty point near either end.
-			If Min(bb, RPross) <= NN1 \ R_PassoMossa Then
+			If Min(bb, RPross) <= NN1 \ 12 Then
 				R.P1 = P1
 				R.P2 = P2
 				Return R
@@ -470,7 +470,7 @@ Partial Public Class frmMain
 		FileAttuale = Nothing
 		' Per-photo arrays hold 1000 entries. Stones has one more layer and is sized for boards up
 		' to 19 by 19.
-		Partita.Ins = New Point(999, R_TerzaSeq4 - 1) {}
+		Partita.Ins = New Point(999, 9) {}
 		Partita.NomeFile = New String(999) {}
 		Partita.Precedenti = New Integer(999) {}
 		Partita.Quante = New Integer(999) {}
@@ -478,8 +478,8 @@ Partial Public Class frmMain
 		Partita.Vertici = New Point(1, 1, 999) {}
 		PdV7D = Nothing
 		' Goban and SG must be at least 19 by 19, and SpaziHT also needs row 19.
-		For i As Integer = 0 To R_Elabora
-			For j As Integer = 0 To R_Elabora
+		For i As Integer = 0 To 18
+			For j As Integer = 0 To 18
 				Goban(i, j) = New Point(0, 0)
 				SG(i, j) = New Size(0, 0)
 			Next j

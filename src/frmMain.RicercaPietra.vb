@@ -159,7 +159,7 @@ Partial Public Class frmMain
             ' here.
             Funzione(8, I) = Sqrt(dA * dA + dB * dB + dC * dC + dD * dD)
             Funzione(9, I) = Sqrt(dE * dE + dF * dF + dG * dG + dH * dH)
-            Funzione(R_TerzaSeq4, I) = Sqrt(dI * dI + dL * dL + dM * dM + dN * dN)
+            Funzione(10, I) = Sqrt(dI * dI + dL * dL + dM * dM + dN * dN)
             ' Folding 1 into -1 makes every occupied point sort as one block. NP = PBianche +
             ' PPietra + 1 is then taken as the first empty column, which holds only if
             ' QuickSortF(7, 1) leaves the -1 entries ahead of the 0 entries.
@@ -214,7 +214,7 @@ Partial Public Class frmMain
         ' intersections.
         For I = 1 To 50
             If ColoreMossa(Mosse) = D("W", -1) Then
-                If (Funzione(8, NP + I - 1) < (Funzione(R_TerzaSeq4, NP + I - 1) * 2 / 3)) Or (Funzione(8, NP + I) - Funzione(8, NP + I - 1) > (6 * DeltaW) And Funzione(8, NP + I - 1) < Funzione(R_TerzaSeq4, NP + I - 1) And I = 1) Then
+                If (Funzione(8, NP + I - 1) < (Funzione(10, NP + I - 1) * 2 / 3)) Or (Funzione(8, NP + I) - Funzione(8, NP + I - 1) > (6 * DeltaW) And Funzione(8, NP + I - 1) < Funzione(10, NP + I - 1) And I = 1) Then
                     HoughS(0, I) = Funzione(0, NP + I - 1)
                     HoughS(1, I) = Funzione(1, NP + I - 1)
                 Else
@@ -227,27 +227,26 @@ Partial Public Class frmMain
         ' below 2/3 of DistW, more than 6 mean gaps ahead of the next point, and below 2/3 of its
         ' own distance to the empty mean. Meeting at least two of the tighter marks (2/9, 18 gaps,
         ' 2/9) sets NessunVoto(1) to False, which skips the Hough check later.
-        If (Funzione(8, NP) < DistW * 2 / 3 And Funzione(8, NP + 1) - Funzione(8, NP) > 6 * DeltaW) And Funzione(8, NP) < (Funzione(R_TerzaSeq4, NP) * 2 / 3) Then
+        If (Funzione(8, NP) < DistW * 2 / 3 And Funzione(8, NP + 1) - Funzione(8, NP) > 6 * DeltaW) And Funzione(8, NP) < (Funzione(10, NP) * 2 / 3) Then
             Incrocio(1).X = Funzione(0, NP)
             Incrocio(1).Y = Funzione(1, NP)
             SEG = Funzione(3, NP)
             NV = 0
             If Funzione(8, NP) < DistW * 2 / 9 Then NV += 1
             If Funzione(8, NP + 1) - Funzione(8, NP) > 18 * DeltaW Then NV += 1
-            If Funzione(8, NP) < (Funzione(R_TerzaSeq4, NP) * 2 / 9) Then NV += 1
+            If Funzione(8, NP) < (Funzione(10, NP) * 2 / 9) Then NV += 1
             If NV >= 2 Then NessunVoto(1) = False Else NessunVoto(1) = True
         End If
 
         ' Slides both 16-wide windows one place along, so the point at NP+1 is judged against the
         ' points after it. The gap from NP+1 to NP+2 and the distance at NP+1 leave the windows.
-        ' The gap from NP+17 to NP+18 and the distance at NP+17 enter them. R_Rianalizza and
-        ' R_Elabora serve here only as the offsets 17 and 18.
-        DeltaW = (DeltaW * 16 - (Funzione(8, NP + 2) - Funzione(8, NP + 1)) + (Funzione(8, NP + R_Elabora) - Funzione(8, NP + R_Rianalizza))) / 16
-        DistW = (DistW * 16 - Funzione(8, NP + 1) + Funzione(8, NP + R_Rianalizza)) / 16
+        ' The gap from NP+17 to NP+18 and the distance at NP+17 enter them.
+        DeltaW = (DeltaW * 16 - (Funzione(8, NP + 2) - Funzione(8, NP + 1)) + (Funzione(8, NP + 18) - Funzione(8, NP + 17))) / 16
+        DistW = (DistW * 16 - Funzione(8, NP + 1) + Funzione(8, NP + 17)) / 16
 
         ' The second candidate at NP+1 uses 0.6 and 0.2 against the empty distance in place of 2/3
         ' and 2/9.
-        If (Funzione(8, NP + 1) < DistW * 2 / 3 And Funzione(8, NP + 2) - Funzione(8, NP + 1) > 6 * DeltaW) And Funzione(8, NP + 1) < Funzione(R_TerzaSeq4, NP + 1) * 0.6 Then
+        If (Funzione(8, NP + 1) < DistW * 2 / 3 And Funzione(8, NP + 2) - Funzione(8, NP + 1) > 6 * DeltaW) And Funzione(8, NP + 1) < Funzione(10, NP + 1) * 0.6 Then
             Incrocio(3).X = Funzione(0, NP + 1)
             Incrocio(3).Y = Funzione(1, NP + 1)
             POL = Funzione(3, NP + 1)
@@ -256,7 +255,7 @@ Partial Public Class frmMain
             NV = 0
             If Funzione(8, NP + 1) < DistW * 2 / 9 Then NV += 1
             If Funzione(8, NP + 2) - Funzione(8, NP + 1) > 18 * DeltaW Then NV += 1
-            If Funzione(8, NP + 1) < Funzione(R_TerzaSeq4, NP + 1) * 0.2 Then NV += 1
+            If Funzione(8, NP + 1) < Funzione(10, NP + 1) * 0.2 Then NV += 1
             ' Each branch of this single-line If runs both assignments, so slot 1 takes the same
             ' verdict as slot 3.
             If NV >= 2 Then NessunVoto(3) = False : NessunVoto(1) = False Else NessunVoto(3) = True : NessunVoto(1) = True
@@ -276,7 +275,7 @@ Partial Public Class frmMain
 
         For I = 1 To 50
             If ColoreMossa(Mosse) = D("B", -1) Then
-                If (Funzione(9, NP + I - 1) < (Funzione(R_TerzaSeq4, NP + I - 1) * 2 / 3)) Or (Funzione(9, NP + I) - Funzione(9, NP + I - 1) > (6 * DeltaB) And Funzione(9, NP + I - 1) < Funzione(R_TerzaSeq4, NP + I - 1) And I = 1) Then
+                If (Funzione(9, NP + I - 1) < (Funzione(10, NP + I - 1) * 2 / 3)) Or (Funzione(9, NP + I) - Funzione(9, NP + I - 1) > (6 * DeltaB) And Funzione(9, NP + I - 1) < Funzione(10, NP + I - 1) And I = 1) Then
                     HoughS(0, I) = Funzione(0, NP + I - 1)
                     HoughS(1, I) = Funzione(1, NP + I - 1)
                 Else
@@ -285,21 +284,21 @@ Partial Public Class frmMain
             End If
         Next
 
-        If (Funzione(9, NP) < DistB * 2 / 3 And Funzione(9, NP + 1) - Funzione(9, NP) > 6 * DeltaB) And Funzione(9, NP) < (Funzione(R_TerzaSeq4, NP) * 2 / 3) Then
+        If (Funzione(9, NP) < DistB * 2 / 3 And Funzione(9, NP + 1) - Funzione(9, NP) > 6 * DeltaB) And Funzione(9, NP) < (Funzione(10, NP) * 2 / 3) Then
             Incrocio(2).X = Funzione(0, NP)
             Incrocio(2).Y = Funzione(1, NP)
             SimNB = Funzione(3, NP)
             NV = 0
             If Funzione(9, NP) < DistB * 2 / 9 Then NV += 1
             If Funzione(9, NP + 1) - Funzione(9, NP) > 18 * DeltaB Then NV += 1
-            If Funzione(9, NP) < (Funzione(R_TerzaSeq4, NP) * 2 / 9) Then NV += 1
+            If Funzione(9, NP) < (Funzione(10, NP) * 2 / 9) Then NV += 1
             If NV >= 2 Then NessunVoto(2) = False Else NessunVoto(2) = True
         End If
 
-        DeltaB = (DeltaB * 16 - (Funzione(9, NP + 2) - Funzione(9, NP + 1)) + (Funzione(9, NP + R_Elabora) - Funzione(9, NP + R_Rianalizza))) / 16
-        DistB = (DistB * 16 - Funzione(9, NP + 1) + Funzione(9, NP + R_Rianalizza)) / 16
+        DeltaB = (DeltaB * 16 - (Funzione(9, NP + 2) - Funzione(9, NP + 1)) + (Funzione(9, NP + 18) - Funzione(9, NP + 17))) / 16
+        DistB = (DistB * 16 - Funzione(9, NP + 1) + Funzione(9, NP + 17)) / 16
 
-        If (Funzione(9, NP + 1) < DistB * 2 / 3 And Funzione(9, NP + 2) - Funzione(9, NP + 1) > 6 * DeltaB) And Funzione(9, NP + 1) < Funzione(R_TerzaSeq4, NP + 1) * 0.6 Then
+        If (Funzione(9, NP + 1) < DistB * 2 / 3 And Funzione(9, NP + 2) - Funzione(9, NP + 1) > 6 * DeltaB) And Funzione(9, NP + 1) < Funzione(10, NP + 1) * 0.6 Then
             Incrocio(4).X = Funzione(0, NP + 1)
             Incrocio(4).Y = Funzione(1, NP + 1)
             SimBN = Funzione(3, NP + 1)
@@ -308,7 +307,7 @@ Partial Public Class frmMain
             NV = 0
             If Funzione(9, NP + 1) < DistB * 2 / 9 Then NV += 1
             If Funzione(9, NP + 2) - Funzione(9, NP + 1) > 18 * DeltaB Then NV += 1
-            If Funzione(9, NP + 1) < Funzione(R_TerzaSeq4, NP + 1) * 0.2 Then NV += 1
+            If Funzione(9, NP + 1) < Funzione(10, NP + 1) * 0.2 Then NV += 1
             If NV >= 2 Then NessunVoto(4) = False : NessunVoto(2) = False Else NessunVoto(4) = True : NessunVoto(2) = True
         End If
 

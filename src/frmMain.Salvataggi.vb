@@ -101,7 +101,7 @@ Partial Public Class frmMain
             Testo = Testo & D("Present moves .....: ", -1) & Format(Partita.Quante(i)) & vbCrLf
             For ii = 1 To Partita.Quante(i)
                 iii = Partita.Precedenti(i) + ii
-                If ii < R_TerzaSeq4 Then
+                If ii < 10 Then
                     Stringa = PKNMossa(ii)
                 Else
                     Stringa = ""
@@ -396,9 +396,9 @@ L1:
         Testo = MosseSGF & ")"
         While Testo <> ""
             lpMosse = 0
-            ' Each pass finds semicolon number R_TerzaSeq4 + 1 and cuts just before it. When fewer
+            ' Each pass finds semicolon number 11 and cuts just before it. When fewer
             ' remain, the whole rest becomes the last line, which ends the loop.
-            For i = 0 To R_TerzaSeq4
+            For i = 0 To 10
                 If InStr(lpMosse + 1, Testo, ";") > 0 Then
                     lpMosse = InStr(lpMosse + 1, Testo, ";")
                 Else
@@ -428,11 +428,11 @@ L1:
     Private Sub SceltaPosizioneNero()
         cmdPosizioneNero.Visible = True
         DisegnaPosN(Status = "End" And Not txtPrimoFile.Text.ToLower.EndsWith(".sgf"))
-        ' Waits until cmdPosizioneNero is hidden, sleeping R_Scarta milliseconds between checks.
+        ' Waits until cmdPosizioneNero is hidden, sleeping Pausa milliseconds between checks.
         ' DoEvents lets any form event run meanwhile, including ones that re-enter this form.
         Do While cmdPosizioneNero.Visible
             Application.DoEvents()
-            Threading.Thread.Sleep(R_Scarta)
+            Threading.Thread.Sleep(Pausa)
         Loop
 
     End Sub
@@ -498,9 +498,9 @@ L1:
                 ' to each of its points, times 100 and rounded. 12.346 pixels becomes 1235.
                 SpaziHT(i, ii) = CInt(Modulo(Goban(AMRp(0, ii).X, AMRp(0, ii).Y), Goban(AMRp(i, ii).X, AMRp(i, ii).Y)) * 100)
             Next i
-            ' Slots from NxN to R_Elabora are cleared, so values left by a larger board don't
+            ' Slots from NxN to 18 are cleared, so values left by a larger board don't
             ' remain.
-            For i = NxN To R_Elabora
+            For i = NxN To 18
                 SpaziHT(i, ii) = 0
             Next i
         Next ii
@@ -573,10 +573,10 @@ L1:
             Do
                 Swapped = 1
                 ' Orders columns Start to NxN * NxN of Funzione ascending by row Element. Rows 0
-                ' to R_TerzaSeq4 move together, so each column stays whole.
+                ' to 10 move together, so each column stays whole.
                 For i = Start To NxN * NxN - Interval
                     If Funzione(Element, i) > Funzione(Element, i + Interval) Then
-                        For ii = 0 To R_TerzaSeq4
+                        For ii = 0 To 10
                             Swap = Funzione(ii, i)
                             Funzione(ii, i) = Funzione(ii, i + Interval)
                             Funzione(ii, i + Interval) = Swap

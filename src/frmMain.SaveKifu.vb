@@ -111,7 +111,7 @@ Partial Public Class frmMain
         End If
 
         ' Fourteen passes fit on a row; with no passes the height is zero.
-        T2 = CInt((1.5 + 1.25 * ((MoveZero - 1) \ R_Mossa2PassoMossa1)) * RK) * Math.Sign(MoveZero)
+        T2 = CInt((1.5 + 1.25 * ((MoveZero - 1) \ 14)) * RK) * Math.Sign(MoveZero)
 
         W2 = Int(21.5 * RK)
         ' Giving W2 the same parity as Larghezza lets the two side borders split evenly. Example:
@@ -134,7 +134,7 @@ Partial Public Class frmMain
 
         ' Distance of the star points from the centre, in lines: 19 gives 240 \ 40 = 6, 13 gives 3
         ' and 9 gives 2.
-        N2 = (NxN * NxN - R_PassoMossa * NxN + 107) \ 40
+        N2 = (NxN * NxN - 12 * NxN + 107) \ 40
         For m = -N2 To N2 Step N2
             For n = -N2 To N2 Step N2
                 ' With m and n at 0, the point lies at 10.75 RK horizontally, the middle of the
@@ -205,9 +205,9 @@ Partial Public Class frmMain
         If MoveZero > 0 Then
             H += T2
             'Disegna Passi
-            NI.DrawString(D("Passes:", -1), Font2, Brushes.Black, 33 * RK / 32, H - (0.5 + 1.25 * ((MoveZero - 1) \ R_Mossa2PassoMossa1)) * RK - TextRenderer.MeasureText(D("Passes:", -1), Font2).Height)
+            NI.DrawString(D("Passes:", -1), Font2, Brushes.Black, 33 * RK / 32, H - (0.5 + 1.25 * ((MoveZero - 1) \ 14)) * RK - TextRenderer.MeasureText(D("Passes:", -1), Font2).Height)
             For j = 0 To MoveZero - 1
-                DisegnaPietra(NI, Font2, PenBlack, (1.75 + (j Mod R_Mossa2PassoMossa1) * 1.2893) * RK + TextRenderer.MeasureText(D("Passes:", -1), Font2).Width, H - (0.5 + 1.25 * ((MoveZero - 1) \ R_Mossa2PassoMossa1)) * RK + 1.25 * (j \ R_Mossa2PassoMossa1) * RK - TextRenderer.MeasureText(D("Passes:", -1), Font2).Height / 2, RK / 2, M2(j, 1), M2(j, 0), ris)
+                DisegnaPietra(NI, Font2, PenBlack, (1.75 + (j Mod 14) * 1.2893) * RK + TextRenderer.MeasureText(D("Passes:", -1), Font2).Width, H - (0.5 + 1.25 * ((MoveZero - 1) \ 14)) * RK + 1.25 * (j \ 14) * RK - TextRenderer.MeasureText(D("Passes:", -1), Font2).Height / 2, RK / 2, M2(j, 1), M2(j, 0), ris)
             Next
         End If
 

@@ -345,15 +345,15 @@ Partial Public Class frmMain
         '
 
         Xc = (x + 1) * DP
-        X1 = R_TerzaSeq4 - Xc
+        X1 = 10 - Xc
         l = (y + 1) * DP
-        Y1 = R_TerzaSeq4 - l
+        Y1 = 10 - l
         k = 0
         If IsNothing(CannyQ) Then CalcolaRettificazione(True)
-        ' Candidate centres span R_TerzaSeq4 pixels each way from the expected vertex. Adding
-        ' X1/Y1 maps them to 0..2*R_TerzaSeq4 in Valori, so 2*R_TerzaSeq4 must not exceed 21.
-        For j1 = l - R_TerzaSeq4 To l + R_TerzaSeq4
-            For i1 = Xc - R_TerzaSeq4 To Xc + R_TerzaSeq4
+        ' Candidate centres span 10 pixels each way from the expected vertex. Adding X1/Y1 maps
+        ' them to 0..20 in Valori, which must hold 21 values.
+        For j1 = l - 10 To l + 10
+            For i1 = Xc - 10 To Xc + 10
                 ' The window reaches 24 pixels beyond each candidate centre, so CannyQ needs that
                 ' margin around every searched point.
                 For Y2 = j1 - 23 - 1 To j1 + 23 + 1
@@ -417,10 +417,10 @@ Partial Public Class frmMain
     Private Function VRead(ByVal line As String, ByVal head As String, ByVal def As Object, ByRef IniOK As Boolean, Optional ByVal min As Integer = Integer.MinValue, Optional ByVal max As Integer = Integer.MinValue) As Object
         Dim a As Object
 
-        ' An integer line must be shorter than head plus R_TerzaSeq4 characters.
+        ' An integer line must be shorter than head plus 10 characters.
         If TypeOf def Is Integer Then
             ' Legge un valore ad un intero
-            If Strings.Left(line, Len(head)) = head And Len(line) > Len(head) And Len(line) < (Len(head) + R_TerzaSeq4) AndAlso IsNumeric(Strings.Right(line, Len(line) - Len(head))) Then
+            If Strings.Left(line, Len(head)) = head And Len(line) > Len(head) And Len(line) < (Len(head) + 10) AndAlso IsNumeric(Strings.Right(line, Len(line) - Len(head))) Then
                 ' La linea in formato corretto appartiene al record giusto
                 a = CInt(Strings.Right(line, Len(line) - Len(head)))
                 If min > Integer.MinValue And CInt(a) < min Then

@@ -169,8 +169,8 @@ Partial Public Class frmMain
             penW.Alignment = Drawing2D.PenAlignment.Center
             Dim pnt As Point = AMRVertice
             If chkRettifica.Checked Then pnt = QDaFoto(pnt)
-            BMP.DrawLine(penW, pnt.X - R_Scarta, pnt.Y, pnt.X + R_Scarta, pnt.Y)
-            BMP.DrawLine(penW, pnt.X, pnt.Y - R_Scarta, pnt.X, pnt.Y + R_Scarta)
+            BMP.DrawLine(penW, pnt.X - 15, pnt.Y, pnt.X + 15, pnt.Y)
+            BMP.DrawLine(penW, pnt.X, pnt.Y - 15, pnt.X, pnt.Y + 15)
             picFoto.Refresh()
             BMP.Dispose()
         End If

@@ -34,9 +34,7 @@ Partial Public Class frmMain
     Private Const Zoom As Integer = 5
 
     ''' <summary>
-    ''' The R_ codes are distinct integers from 0 to 18, and Risposta holds one of them. Two array
-    ''' sizes are derived from R_TerzaSeq4 and R_QuartaSeq4, so these values must stay in step with
-    ''' those arrays.
+    ''' The R_ codes are distinct integers from 0 to 18, and Risposta holds one of them.
     ''' </summary>
     Private Const R_Nessuna As Integer = 0          'Non restituisce nulla.
     Private Const R_Passo As Integer = 1            'Restituisce il punto giocato.
@@ -100,10 +98,9 @@ Partial Public Class frmMain
     Private FotoRettRosso As Image(Of Bgr, Byte)
     Private FotoTemporanea As Image(Of Bgr, Byte)
     ''' <summary>
-    ''' The first bound comes from R_QuartaSeq4 (11), so there are 11 rows with indexes 0 to 10,
-    ''' each with 365 columns. Renumbering the R_ codes resizes this array.
+    ''' There are 11 rows with indexes 0 to 10, each with 365 columns.
     ''' </summary>
-    Private Funzione(R_QuartaSeq4 - 1, 364) As Double
+    Private Funzione(10, 364) As Double
     ''' <summary>
     ''' With bounds of 18 this holds 19 x 19 entries, indexed 0 to 18 on each axis.
     ''' </summary>
@@ -164,10 +161,9 @@ Partial Public Class frmMain
     Private Pfoto As PointF
     Private Pietre(3) As Integer
     ''' <summary>
-    ''' The bound R_TerzaSeq4 - 1 is 9, so there are 10 slots. Renumbering the R_ codes changes this
-    ''' size too.
+    ''' There are 10 slots, indexed 0 to 9.
     ''' </summary>
-    Private PKNMossa(R_TerzaSeq4 - 1) As String 'Memorizza mosse PhotoKifu
+    Private PKNMossa(9) As String 'Memorizza mosse PhotoKifu
     Private PosN As String = "S"              'Variabile "cerniera" per non cambiare ogni voce.
     Private Risposta As Integer               'Nessuna, Mossa, Ignora, Prima, Seconda, Due, Passo.
     ''' <summary>
@@ -295,7 +291,7 @@ Partial Public Class frmMain
     ''' entries.
     ''' </summary>
     Private Sub DimensionaPartita()
-        ReDim Partita.Ins(999, R_TerzaSeq4 - 1) : ReDim Partita.NomeFile(999)
+        ReDim Partita.Ins(999, 9) : ReDim Partita.NomeFile(999)
         ReDim Partita.Precedenti(999) : ReDim Partita.Quante(999)
         ReDim Partita.Stones(18, 18, 1000)
         ReDim Partita.Vertici(1, 1, 999)
