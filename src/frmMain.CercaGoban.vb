@@ -434,17 +434,6 @@ Partial Public Class frmMain
     End Function
 #End Region
 
-#Region "---------- <Debug> ----------"
-    Private Sub H2Debug _
-     (ByVal DebugLevel As Integer, ByVal AngoloMin As IndiceValore, ByVal Delta() As Double, ByVal DimG As Integer, _
-      ByVal Fascio() As PointF, ByVal HS1 As Emgu.CV.Image(Of Gray, Byte), ByVal IndiciDiagonale As Point, ByVal m() As Double, _
-      ByVal MaxX As Integer, ByVal Mediana As PointF, ByVal MinX As Integer, ByVal n() As Integer, ByVal NormaMin As IndiceValore, _
-      ByVal Orizzontale As Integer, ByVal Orizzontali() As RettaHS, ByVal Pdiag() As PointF, ByVal PInfty() As PointF, _
-      ByVal POK(,) As PointF, ByVal Q() As PointF, ByVal RawLines As Emgu.CV.Util.VectorOfPointF, ByVal RettaCV(,) As PointF, _
-      ByVal RetteMax As Integer, ByVal ShiftHS1 As Integer, ByVal ShiftV As Integer, ByVal Verticali() As RettaHS, ByVal VLT As PointF)
-    End Sub
-#End Region
-
 #Region "---------- <Funzioni> ----------"
     Private Function H2DistanzaMediana _
      (ByVal Delta() As Double, ByVal VPr As Integer, ByVal NRette As Integer) As PointF

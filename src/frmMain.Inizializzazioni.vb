@@ -616,15 +616,15 @@ Partial Public Class frmMain
 
         ' With On Error Resume Next, a failing read leaves that setting as it was and carries on.
         On Error Resume Next
-        Dim DefaultError As Boolean = True
+        Dim IniOK As Boolean = True
         PKini = New StreamReader(HomePath & "PhotoKifu.ini")
 
-        ' DefaultError starts True and turns False at any mismatch, including a header with
+        ' IniOK starts True and turns False at any mismatch, including a header with
         ' another version. When it ends up False, the file is rewritten at the end.
-        If PKini.ReadLine <> "[PhotoKifu v" & Versione & " by Luca Ferri & Paolo Gatti]" Then DefaultError = False
+        If PKini.ReadLine <> "[PhotoKifu v" & Versione & " by Luca Ferri & Paolo Gatti]" Then IniOK = False
         ' Lines are read in a fixed order with no key lookup, so a missing or extra line shifts
         ' every value after it.
-        Select Case VRead(PKini.ReadLine, "Language=", "EN", DefaultError, Integer.MinValue, Integer.MinValue)
+        Select Case VRead(PKini.ReadLine, "Language=", "EN", IniOK, Integer.MinValue, Integer.MinValue)
             Case "EN" : optEN.Checked = True
             Case "IT" : optIT.Checked = True
             Case Else
@@ -633,36 +633,36 @@ Partial Public Class frmMain
                 Else
                     optEN.Checked = True
                 End If
-                DefaultError = False
+                IniOK = False
         End Select
-        chkMassimizza.Checked = VRead(PKini.ReadLine, "MaximiseOnError=", False, DefaultError, Integer.MinValue, Integer.MinValue)
-        chkPK.Checked = VRead(PKini.ReadLine, "SavePK=", True, DefaultError, Integer.MinValue, Integer.MinValue)
-        chkSGF.Checked = VRead(PKini.ReadLine, "SaveSGF=", True, DefaultError, Integer.MinValue, Integer.MinValue)
-        chkKifu.Checked = VRead(PKini.ReadLine, "SaveKifu=", True, DefaultError, Integer.MinValue, Integer.MinValue)
-        chkDecorazioni.Checked = VRead(PKini.ReadLine, "ShowCoordinates=", False, DefaultError, Integer.MinValue, Integer.MinValue)
-        chkMostraFoto.Checked = VRead(PKini.ReadLine, "ShowElaboration=", True, DefaultError, Integer.MinValue, Integer.MinValue)
-        chkRettifica.Checked = VRead(PKini.ReadLine, "ShowRectification=", False, DefaultError, Integer.MinValue, Integer.MinValue)
-        If PKini.ReadLine <> "" Then DefaultError = False
-        If PKini.ReadLine <> "[Kifu]" Then DefaultError = False
-        Select Case VRead(PKini.ReadLine, "Unit=", "in", DefaultError, Integer.MinValue, Integer.MinValue)
+        chkMassimizza.Checked = VRead(PKini.ReadLine, "MaximiseOnError=", False, IniOK, Integer.MinValue, Integer.MinValue)
+        chkPK.Checked = VRead(PKini.ReadLine, "SavePK=", True, IniOK, Integer.MinValue, Integer.MinValue)
+        chkSGF.Checked = VRead(PKini.ReadLine, "SaveSGF=", True, IniOK, Integer.MinValue, Integer.MinValue)
+        chkKifu.Checked = VRead(PKini.ReadLine, "SaveKifu=", True, IniOK, Integer.MinValue, Integer.MinValue)
+        chkDecorazioni.Checked = VRead(PKini.ReadLine, "ShowCoordinates=", False, IniOK, Integer.MinValue, Integer.MinValue)
+        chkMostraFoto.Checked = VRead(PKini.ReadLine, "ShowElaboration=", True, IniOK, Integer.MinValue, Integer.MinValue)
+        chkRettifica.Checked = VRead(PKini.ReadLine, "ShowRectification=", False, IniOK, Integer.MinValue, Integer.MinValue)
+        If PKini.ReadLine <> "" Then IniOK = False
+        If PKini.ReadLine <> "[Kifu]" Then IniOK = False
+        Select Case VRead(PKini.ReadLine, "Unit=", "in", IniOK, Integer.MinValue, Integer.MinValue)
             Case "cm" : cboLarghezza.SelectedIndex = 0
             Case "in" : cboLarghezza.SelectedIndex = 1
             Case "px" : cboLarghezza.SelectedIndex = 2
             Case Else
-                DefaultError = False
+                IniOK = False
                 cboLarghezza.SelectedIndex = 1
         End Select
-        txtLarghezza.Text = VRead(PKini.ReadLine, "Width=", "8", DefaultError, Integer.MinValue, Integer.MinValue)
+        txtLarghezza.Text = VRead(PKini.ReadLine, "Width=", "8", IniOK, Integer.MinValue, Integer.MinValue)
         ' Only the first comma is turned into a dot.
         If InStr(txtLarghezza.Text, ",") > 0 Then Mid(txtLarghezza.Text, InStr(txtLarghezza.Text, ","), 1) = "."
-        txtDPI.Text = VRead(PKini.ReadLine, "DPI=", "300", DefaultError, Integer.MinValue, Integer.MinValue)
+        txtDPI.Text = VRead(PKini.ReadLine, "DPI=", "300", IniOK, Integer.MinValue, Integer.MinValue)
 
         PKini.Close()
         On Error GoTo 0
 
         CheckDimensioneKifu()
 
-        If Not DefaultError Then
+        If Not IniOK Then
             Beep()
             SaveINI()
         End If
