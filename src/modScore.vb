@@ -100,15 +100,9 @@ Public Module modScore
     ''' </summary>
     Private stringhe(0 To 100) As stringa
     Private areabianca, areanera, territoriobianco, territorionero As Double
-    Private backupImage As Bitmap
-    Private bianchesgf As String
     Private catturebianche, catturenere As Integer
     Private checkspecial As Boolean
-    Private copia As Image
-    Private dx, dy As Integer
-    Private gr, lf, str, N1, NG, NS, pass As Integer
-    Private Pietra As Integer
-    Private handicapsgf As String
+    Private gr, lf, N1, NG, NS As Integer
     ''' <summary>
     ''' The board: 1 black, -1 white, 0 empty, for x and y from 0 to N1. Scoring overwrites it.
     ''' </summary>
@@ -126,7 +120,6 @@ Public Module modScore
     ''' Entries 1 to the count CercaSeki returns, each a seki stone multiplied by its colour.
     ''' </summary>
     Private seki(0 To 100) As Drawing.Point
-    Private vittoria As String
 
     Private Function Amico(ByVal x As Integer, ByVal y As Integer, ByVal colore As Integer) As Boolean
         ' AndAlso binds tighter than OrElse. Friendly means off the board, or on it and neither an
@@ -154,10 +147,10 @@ Public Module modScore
                 Dim y As Integer = Gruppi(gr).element(a).p(b).Y
             Next
         Next
-        ' Funz only appends to liberta, so the list is cleared first to hold just current
+        ' ContaElementi only appends to liberta, so the list is cleared first to hold just current
         ' liberties.
         stringhe(S).liberta.Clear()
-        stringhe(S).liberties = Funz(S, "LS")
+        stringhe(S).liberties = ContaElementi(S, "LS")
         CL = CInt(stringhe(S).liberties)
         For Each Punto As Drawing.Point In stringhe(S).liberta
             ' A liberty where the opponent would be in atari is worth one more, but only when the
@@ -178,13 +171,12 @@ Public Module modScore
         If bonus(S) Then stringhe(S).liberties += 1 / 2
         ' Order matters. E2 and E3 reject points next to eyes already in occhi, and SE skips
         ' points already in occhi.
-        stringhe(S).eyes = Funz(S, "E1")
-        stringhe(S).eyes += Funz(S, "E2")
-        stringhe(S).eyes += Funz(S, "E3")
-        stringhe(S).specialEyes = Funz(S, "SE")
-        stringhe(S).eyeLikes = Funz(S, "EL")
+        stringhe(S).eyes = ContaElementi(S, "E1")
+        stringhe(S).eyes += ContaElementi(S, "E2")
+        stringhe(S).eyes += ContaElementi(S, "E3")
+        stringhe(S).specialEyes = ContaElementi(S, "SE")
+        stringhe(S).eyeLikes = ContaElementi(S, "EL")
         stringhe(S).groupTerritory = CalcolaTerritorio(gr)
-        str = S
     End Sub
 
     ''' <summary>
@@ -596,7 +588,7 @@ Public Module modScore
                     vuotiarr(I, J) = 1
                 End If
                 If finale(I, J) <> 0 AndAlso ID(I, J) <> 0 Then
-                    vuotiarr(I, J) = Funz(ID(I, J), "LS")
+                    vuotiarr(I, J) = ContaElementi(ID(I, J), "LS")
                 End If
                 ' Removed stones get 500, so K1 < 500 means the stone's string survived removal.
                 If finale(I, J) <> 0 AndAlso statiarr(I, J) = 0 Then
@@ -627,7 +619,7 @@ Public Module modScore
             NG = CalcolaGruppi()
             For II = 1 To 100
                 If stringhe(II).size > 0 Then
-                    stringhe(II).liberties = Funz(II, "LS")
+                    stringhe(II).liberties = ContaElementi(II, "LS")
                 End If
             Next II
             Do
@@ -673,7 +665,7 @@ Public Module modScore
                                 NG = CalcolaGruppi()
                                 For II = 1 To 100
                                     If stringhe(II).size > 0 Then
-                                        stringhe(II).liberties = Funz(II, "LS")
+                                        stringhe(II).liberties = ContaElementi(II, "LS")
                                     End If
                                 Next II
                                 intem = True
@@ -714,7 +706,7 @@ Public Module modScore
 
             For II = 1 To 100
                 If stringhe(II).size > 0 Then
-                    stringhe(II).liberties = Funz(II, "LS")
+                    stringhe(II).liberties = ContaElementi(II, "LS")
                 End If
             Next II
 
@@ -754,7 +746,7 @@ Public Module modScore
                                 NG = CalcolaGruppi()
                                 For II = 1 To 100
                                     If stringhe(II).size > 0 Then
-                                        stringhe(II).liberties = Funz(II, "LS")
+                                        stringhe(II).liberties = ContaElementi(II, "LS")
                                     End If
                                 Next II
                                 intem = True
@@ -811,7 +803,7 @@ Public Module modScore
                 For J = 0 To N1
                     If intensity(I, J) = 0 AndAlso finale(I, J) <> 0 Then
                         II = ID(I, J)
-                        If Funz(II, "LS") = 1 Then
+                        If ContaElementi(II, "LS") = 1 Then
                             Punto = CType(stringhe(II).liberta(0), Drawing.Point)
                             If Not finecheck.Contains(Punto) Then
                                 finecheck.Add(Punto)
@@ -1162,9 +1154,9 @@ Public Module modScore
         For I = 1 To 99
             ' The first string needs at least 2 liberties or must be a single stone with 1. The
             ' second needs at least 2.
-            If stringhe(I).size > 0 AndAlso (Funz(I, "LS") > 1 OrElse (Funz(I, "LS") = 1 AndAlso stringhe(I).size = 1)) Then
+            If stringhe(I).size > 0 AndAlso (ContaElementi(I, "LS") > 1 OrElse (ContaElementi(I, "LS") = 1 AndAlso stringhe(I).size = 1)) Then
                 For II = I + 1 To 100
-                    If stringhe(II).size > 0 AndAlso stringhe(I).colore = stringhe(II).colore AndAlso Funz(II, "LS") > 1 Then
+                    If stringhe(II).size > 0 AndAlso stringhe(I).colore = stringhe(II).colore AndAlso ContaElementi(II, "LS") > 1 Then
                         ripeti = False
                         For KK = 1 To stringhe(I).size
                             Dim x As Integer = stringhe(I).p(KK).X
@@ -1600,7 +1592,7 @@ Public Module modScore
         Dim backuphoshuga(0 To 18, 0 To 18) As Integer
         For I = 1 To 99
             For J = I + 1 To 100
-                If stringhe(I).size > 0 AndAlso stringhe(J).size > 0 AndAlso stringhe(I).colore = -stringhe(J).colore AndAlso Funz(I, "LS") = 1 AndAlso Funz(J, "LS") = 1 AndAlso stringhe(I).status > 100 AndAlso stringhe(J).status > 100 Then
+                If stringhe(I).size > 0 AndAlso stringhe(J).size > 0 AndAlso stringhe(I).colore = -stringhe(J).colore AndAlso ContaElementi(I, "LS") = 1 AndAlso ContaElementi(J, "LS") = 1 AndAlso stringhe(I).status > 100 AndAlso stringhe(J).status > 100 Then
                     Dim p1, p2 As Drawing.Point
                     Dim xhoshuga, yhoshuga As Integer
                     p1 = CType(stringhe(I).liberta(0), Drawing.Point)
@@ -1613,10 +1605,10 @@ Public Module modScore
                         Array.Copy(finale, backuphoshuga, 361)
                         finale(xhoshuga, yhoshuga) = stringhe(I).colore
                         CheckCatture(xhoshuga, yhoshuga)
-                        ' The new stone takes I's ID only so that Funz counts it; ID is cleared
+                        ' The new stone takes I's ID only so that ContaElementi counts it; ID is cleared
                         ' again after.
                         ID(xhoshuga, yhoshuga) = I
-                        Dim [lib] As Integer = Funz(I, "LS")
+                        Dim [lib] As Integer = ContaElementi(I, "LS")
                         Array.Copy(backuphoshuga, finale, 361)
                         ID(xhoshuga, yhoshuga) = 0
                         If [lib] = 1 Then
@@ -1626,7 +1618,7 @@ Public Module modScore
                             finale(xhoshuga, yhoshuga) = stringhe(J).colore
                             CheckCatture(xhoshuga, yhoshuga)
                             ID(xhoshuga, yhoshuga) = J
-                            Dim lib1 As Integer = Funz(J, "LS")
+                            Dim lib1 As Integer = ContaElementi(J, "LS")
                             Array.Copy(backuphoshuga, finale, 361)
                             ID(xhoshuga, yhoshuga) = 0
                             If lib1 = 1 Then
@@ -1848,30 +1840,34 @@ Public Module modScore
         Return False
     End Function
 
-    Private Function Funz(ByVal st As Integer, ByVal elemento As String) As Integer
+    ''' <summary>
+    ''' Counts, for string st, the elements named by elemento: LS liberties, E1 to E3 eyes of each
+    ''' kind, SE special eyes, EL eye-like points.
+    ''' </summary>
+    Private Function ContaElementi(ByVal st As Integer, ByVal elemento As String) As Integer
         Dim i, j As Integer
 
         Select Case elemento
 
             Case "LS"
-                Funz = 0
+                ContaElementi = 0
                 For i = 0 To N1
                     For j = 0 To N1
                         If finale(i, j) = 0 Then
                             If i > 0 AndAlso ID(i - 1, j) = st Then
-                                Funz = Funz + 1
+                                ContaElementi = ContaElementi + 1
                                 If Not stringhe(st).liberta.Contains(New Point(i, j)) Then stringhe(st).liberta.Add(New Point(i, j))
                             Else
                                 If i < N1 AndAlso ID(i + 1, j) = st Then
-                                    Funz = Funz + 1
+                                    ContaElementi = ContaElementi + 1
                                     If Not stringhe(st).liberta.Contains(New Point(i, j)) Then stringhe(st).liberta.Add(New Point(i, j))
                                 Else
                                     If j > 0 AndAlso ID(i, j - 1) = st Then
-                                        Funz = Funz + 1
+                                        ContaElementi = ContaElementi + 1
                                         If Not stringhe(st).liberta.Contains(New Point(i, j)) Then stringhe(st).liberta.Add(New Point(i, j))
                                     Else
                                         If j < N1 AndAlso ID(i, j + 1) = st Then
-                                            Funz = Funz + 1
+                                            ContaElementi = ContaElementi + 1
                                             If Not stringhe(st).liberta.Contains(New Point(i, j)) Then stringhe(st).liberta.Add(New Point(i, j))
                                         End If
                                     End If
@@ -1881,65 +1877,65 @@ Public Module modScore
                     Next j
                 Next i
 
-                Return Funz
+                Return ContaElementi
 
             Case "E1"
-                Funz = 0
+                ContaElementi = 0
                 For Each punto As Drawing.Point In stringhe(st).adiacenze
                     If Occhio1(punto, st) Then
-                        Funz = Funz + 1
+                        ContaElementi = ContaElementi + 1
                         If Not stringhe(st).occhi.Contains(punto) Then stringhe(st).occhi.Add(punto)
                     End If
                 Next punto
 
-                Return Funz
+                Return ContaElementi
 
             Case "E2"
 
-                Funz = 0
+                ContaElementi = 0
                 For Each punto As Drawing.Point In stringhe(st).adiacenze
                     If Occhio2(punto, st) Then
-                        Funz = Funz + 1
+                        ContaElementi = ContaElementi + 1
                         If Not stringhe(st).occhi.Contains(punto) Then stringhe(st).occhi.Add(punto)
                     End If
                 Next punto
 
-                Return Funz
+                Return ContaElementi
 
             Case "E3"
 
-                Funz = 0
+                ContaElementi = 0
                 For Each punto As Drawing.Point In stringhe(st).adiacenze
                     If Occhio3(punto, st) Then
-                        Funz = Funz + 1
+                        ContaElementi = ContaElementi + 1
                         If Not stringhe(st).occhi.Contains(punto) Then stringhe(st).occhi.Add(punto)
                     End If
                 Next punto
 
-                Return Funz
+                Return ContaElementi
 
             Case "SE"
-                Funz = 0
+                ContaElementi = 0
                 For Each punto As Drawing.Point In stringhe(st).adiacenze
                     If Occhiospeciale(punto, st) AndAlso Not stringhe(st).occhi.Contains(punto) Then
-                        Funz = Funz + 1
+                        ContaElementi = ContaElementi + 1
                         If Not stringhe(st).occhispeciali.Contains(punto) Then stringhe(st).occhispeciali.Add(punto)
                     End If
                 Next punto
-                Return Funz
+                Return ContaElementi
             Case "EL"
 
-                Funz = 0
+                ContaElementi = 0
                 For Each punto As Drawing.Point In stringhe(st).adiacenze
                     If SimilOcchio(punto, st) Then
-                        Funz = Funz + 1
+                        ContaElementi = ContaElementi + 1
                         If Not stringhe(st).similocchi.Contains(punto) Then stringhe(st).similocchi.Add(punto)
                     End If
                 Next punto
 
-                Return Funz
+                Return ContaElementi
             Case Else
-                Funz = 0
+                ContaElementi = 0
 
         End Select
 
@@ -2063,7 +2059,7 @@ Public Module modScore
         If stringhe(st).size = 1 AndAlso Gruppi(stringhe(st).group).size = 1 AndAlso stringhe(st).liberta.Count = 2 Then
             sotto = True
             Dim danger As New ArrayList
-            ' Iterate over a copy, because Funz below clears and refills liberta.
+            ' Iterate over a copy, because ContaElementi below clears and refills liberta.
             danger = CType(stringhe(st).liberta.Clone, ArrayList)
             sum = 0
             For Each Punto In danger
@@ -2073,11 +2069,11 @@ Public Module modScore
                 sum += tmp
 
                 If tmp = 2 Then
-                    ' The extension gets st's ID only so Funz counts it; the ID is set back to 0
+                    ' The extension gets st's ID only so ContaElementi counts it; the ID is set back to 0
                     ' after.
                     ID(Punto.X, Punto.Y) = st
                     stringhe(st).liberta.Clear()
-                    Funz(st, "LS")
+                    ContaElementi(st, "LS")
                     Dim sum2 As Integer = 0
                     For Each Punto2 As Drawing.Point In stringhe(st).liberta
 
@@ -2456,7 +2452,7 @@ Public Module modScore
                     If finale(i, j) = -stringhe(st).colore AndAlso (i = vx Or j = vy) Then Return False
                     If finale(i, j) = -stringhe(st).colore AndAlso (vx = 0 Or vx = N1 Or vy = 0 Or vy = N1) Then Return False
                     If finale(i, j) = -stringhe(st).colore AndAlso (Not i = vx) And (Not j = vy) Then Q2 += 1
-                    ' This reads the string's occhispeciali while Funz is still filling it, so the
+                    ' This reads the string's occhispeciali while ContaElementi is still filling it, so the
                     ' order of adiacenze can change the result.
                     If finale(i, j) = stringhe(st).colore OrElse stringhe(st).occhi.Contains(New Point(i, j)) OrElse stringhe(st).occhispeciali.Contains(New Point(i, j)) OrElse InAtari(i, j, -stringhe(st).colore) Then Q1 += 1
                 End If
@@ -2521,7 +2517,7 @@ Public Module modScore
                         If b Then
                             NS = CalcolaStringhe()
                             C = ID(i, j)
-                            If Funz(C, "LS") > 0 Then
+                            If ContaElementi(C, "LS") > 0 Then
                                 z = CType(stringhe(C).liberta(0), Drawing.Point)
                                 finale(z.X, z.Y) = a
                                 RiempieKO = RiempieKO + 1
@@ -2568,7 +2564,7 @@ Public Module modScore
 
                     ' The trial stone has no ID, so only liberties freed by captures next to s
                     ' raise the count.
-                    If (Funz(s, "LS") > 1 And l = 1) OrElse (Funz(s, "LS") >= 1 And l = 0) Then
+                    If (ContaElementi(s, "LS") > 1 And l = 1) OrElse (ContaElementi(s, "LS") >= 1 And l = 0) Then
                         RimuoveAtari = New Point(JI, JJ)
                         Array.Copy(backup, finale, 361)
                         Exit Function
