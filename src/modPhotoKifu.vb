@@ -1,9 +1,5 @@
 Option Strict On
 
-Imports System.Windows.Forms
-Imports System.Runtime.InteropServices
-Imports System.IO
-
 Module modPhotoKifu
     Public HomePath As String
 
@@ -31,7 +27,7 @@ Module modPhotoKifu
     ''' Current interface language. It starts as en and is the fallback whenever D or DKey gets an
     ''' out-of-range Lingua.
     ''' </summary>
-    Public L As Integer = 0
+    Public L As Integer = en
     ''' <summary>
     ''' English-to-Italian pairs, with keys equal to the English text. English has no dictionary of
     ''' its own and is answered by checking key membership here.

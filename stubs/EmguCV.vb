@@ -12,24 +12,6 @@ Imports System.Linq
 Imports Emgu.CV.CvEnum
 Imports Emgu.CV.Structure
 
-Namespace Emgu
-    ''' <summary>Gives the imported namespace Emgu a type.</summary>
-    Public NotInheritable Class Marcatore
-    End Class
-End Namespace
-
-Namespace Emgu.Util
-    ''' <summary>Gives the imported namespace Emgu.Util a type.</summary>
-    Public NotInheritable Class Marcatore
-    End Class
-End Namespace
-
-Namespace Emgu.CV.UI
-    ''' <summary>Gives the imported namespace Emgu.CV.UI a type.</summary>
-    Public NotInheritable Class Marcatore
-    End Class
-End Namespace
-
 Namespace Emgu.CV.CvEnum
     Public Enum BorderType
         Constant = 0
