@@ -81,7 +81,6 @@ Partial Public Class frmMain
     Private EffettuataCalibrazioneManuale As Boolean = False
     Private Evidenzia As Boolean = True
     Private EvitareAMR As Boolean = False
-    Private FHT As Boolean
     Private FHTee As Boolean = True
     Private FileAttuale As Image(Of Bgr, Byte)
     ''' <summary>
@@ -128,8 +127,6 @@ Partial Public Class frmMain
     ''' </summary>
     Private Incrocio(4) As Point
     Private LatoOrtogonale As Double = 1
-    Private LGColore As Integer               'Numero di pezzi dello stesso colore
-    Private LGTotL As Integer                 'Numero di righe o colonne
     Private Manuale As Boolean
     Private Matrice As Mat
     Private MatriceInversa As Mat
@@ -141,7 +138,7 @@ Partial Public Class frmMain
     Private MG(2) As Image(Of Bgr, Byte)
     Private MGPietre(1) As Image(Of Bgr, Byte)
     Private MossaAttuale As Integer           'Indice della mossa attuale
-    Private Mosse As Integer                  'Numero di colonne della lista
+    Private Mosse As Integer                  'Numero della prossima mossa della lista
     Private MossePrima As Integer             'Numero massimo di mosse rimaste indietro
     Private MosseSGF As String
     Private NMosse As Integer
@@ -158,7 +155,6 @@ Partial Public Class frmMain
     Private NxN As Integer                    'Linee del goban (19 sul 19x19)
     Private PdV7D As Point7D
     Private Partita As Struttura
-    Private Pfoto As PointF
     Private Pietre(3) As Integer
     ''' <summary>
     ''' There are 10 slots, indexed 0 to 9.
