@@ -1,7 +1,7 @@
 ' Stand-in for Emgu CV (a .NET wrapper of OpenCV), which no package registry serves here.
 ' It is a small managed replacement written from PhotoKifu's calls, with only the members that
-' PhotoKifu uses (see shared/emgu-members.md), doing the real work on real pixels. Decoding and
-' encoding of image files are handed on to System.Drawing.
+' PhotoKifu uses, doing the real work on real pixels. Decoding and encoding of image files are
+' handed on to System.Drawing.
 Option Strict On
 
 Imports System.Collections.Generic
