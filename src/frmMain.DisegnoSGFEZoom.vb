@@ -279,7 +279,7 @@ Partial Public Class frmMain
         Dim K As Point
         ' Keeps 5·(2·LatoLente + 1) within picStones.Width. A width of 300 gives 29, a 59 px lens
         ' and a 295 px image.
-        Dim LatoLente As Integer = (picStones.Width \ 5 - 1) \ 2
+        Dim LatoLente As Integer = (picStones.Width \ Zoom - 1) \ 2
         Dim LatoCar As Integer = Math.Min(8, LatoLente \ 2)
         Dim Riquadrino, PuntoNero As Point
         Dim PuntoZero As Point
@@ -319,9 +319,9 @@ Partial Public Class frmMain
         FileAttuale.ROI = New Rectangle(K.X - LatoLente, K.Y - LatoLente, 2 * LatoLente + 1, 2 * LatoLente + 1)
         Dim Lente As Image(Of Bgr, Byte) = FileAttuale.Copy
         If MG(0) IsNot Nothing Then MG(0).Dispose()
-        MG(0) = Lente.Resize(5, Inter.Area) : Lente.Dispose()
+        MG(0) = Lente.Resize(Zoom, Inter.Area) : Lente.Dispose()
         FileAttuale.ROI = Nothing
-        Call CompletaRitaglio(MG(0), 5 * (2 * LatoLente + 1), E)
+        Call CompletaRitaglio(MG(0), Zoom * (2 * LatoLente + 1), E)
 
         If (Not ClickSuFoto) And (K.X >= 0) And (K.Y >= 0) And (K.X < FileAttuale.Width) And (K.Y < FileAttuale.Height) Then
             ' BT.601 luma, with index 2 as red in BGR order. The cross-hair colour contrasts with
@@ -333,15 +333,15 @@ Partial Public Class frmMain
             End If
             ' The arms start 5 px from the centre, one magnified pixel, so the pixel under the
             ' pointer stays visible.
-            CvInvoke.Line(MG(0), New Point(MG(0).Size.Width \ 2, MG(0).Size.Height \ 2 - 5), New Point(MG(0).Size.Width \ 2, MG(0).Size.Height \ 2 - 5 * LatoCar), Colore, 1)
-            CvInvoke.Line(MG(0), New Point(MG(0).Size.Width \ 2 + 5, MG(0).Size.Height \ 2), New Point(MG(0).Size.Width \ 2 + 5 * LatoCar, MG(0).Size.Height \ 2), Colore, 1)
-            CvInvoke.Line(MG(0), New Point(MG(0).Size.Width \ 2, MG(0).Size.Height \ 2 + 5), New Point(MG(0).Size.Width \ 2, MG(0).Size.Height \ 2 + 5 * LatoCar), Colore, 1)
-            CvInvoke.Line(MG(0), New Point(MG(0).Size.Width \ 2 - 5, MG(0).Size.Height \ 2), New Point(MG(0).Size.Width \ 2 - 5 * LatoCar, MG(0).Size.Height \ 2), Colore, 1)
+            CvInvoke.Line(MG(0), New Point(MG(0).Size.Width \ 2, MG(0).Size.Height \ 2 - Zoom), New Point(MG(0).Size.Width \ 2, MG(0).Size.Height \ 2 - Zoom * LatoCar), Colore, 1)
+            CvInvoke.Line(MG(0), New Point(MG(0).Size.Width \ 2 + Zoom, MG(0).Size.Height \ 2), New Point(MG(0).Size.Width \ 2 + Zoom * LatoCar, MG(0).Size.Height \ 2), Colore, 1)
+            CvInvoke.Line(MG(0), New Point(MG(0).Size.Width \ 2, MG(0).Size.Height \ 2 + Zoom), New Point(MG(0).Size.Width \ 2, MG(0).Size.Height \ 2 + Zoom * LatoCar), Colore, 1)
+            CvInvoke.Line(MG(0), New Point(MG(0).Size.Width \ 2 - Zoom, MG(0).Size.Height \ 2), New Point(MG(0).Size.Width \ 2 - Zoom * LatoCar, MG(0).Size.Height \ 2), Colore, 1)
         End If
         If (Math.Abs(PuntoZero.X - K.X) <= LatoLente + DimensionePuntoRosso) And (Math.Abs(PuntoZero.Y - K.Y) <= LatoLente + DimensionePuntoRosso) Then
             ' Source offsets scale by 5: a corner 3 px right and 2 px up lands at +15, −10 from
             ' the centre.
-            PuntoNero = New Point(MG(0).Size.Width \ 2 + 5 * (PuntoZero.X - K.X), MG(0).Size.Height \ 2 + 5 * (PuntoZero.Y - K.Y))
+            PuntoNero = New Point(MG(0).Size.Width \ 2 + Zoom * (PuntoZero.X - K.X), MG(0).Size.Height \ 2 + Zoom * (PuntoZero.Y - K.Y))
             CvInvoke.Line(MG(0), New Point(PuntoNero.X - DimensioneColoreQuadratino, PuntoNero.Y), New Point(PuntoNero.X + DimensioneColoreQuadratino, PuntoNero.Y), New Bgr(Color.Red).MCvScalar, 3)
             CvInvoke.Line(MG(0), New Point(PuntoNero.X, PuntoNero.Y - DimensioneColoreQuadratino), New Point(PuntoNero.X, PuntoNero.Y + DimensioneColoreQuadratino), New Bgr(Color.Red).MCvScalar, 3)
             Theta = DimensionePietra(Riquadrino.X, Riquadrino.Y, 6)
